@@ -42,7 +42,7 @@ Partial Public Class AddMovie
                 ContentByte = MyWC.DownloadData("http://www.imdb.com/title/" & aryMovieIds(lstResults.SelectedIndex))
                 ' Encoding.Default is the system ANSI code page. Pages in another encoding may
                 ' come out with wrong characters.
-                WebContent = Text.Encoding.Default.GetString(ContentByte)
+                WebContent = System.Text.Encoding.Default.GetString(ContentByte)
 
                 lblStatus.Text = Me.LocalizationString(10044) 'IMDB page retrieved
                 System.Windows.Forms.Application.DoEvents()
@@ -259,7 +259,7 @@ Partial Public Class AddMovie
                         lblStatus.Text = Me.LocalizationString(10063)
                         System.Windows.Forms.Application.DoEvents()
 
-                        strTmpVideoDetectiveXMLURL = Text.Encoding.Default.GetString(ContentByte)
+                        strTmpVideoDetectiveXMLURL = System.Text.Encoding.Default.GetString(ContentByte)
 
                     Catch ex As Exception
 
@@ -295,7 +295,7 @@ Partial Public Class AddMovie
                                     Dim ContentByteVDScript() As Byte
                                     Try
                                         ContentByteVDScript = MyWC.DownloadData(strVDScriptURL)
-                                        strTmpVDScriptXML = Text.Encoding.Default.GetString(ContentByteVDScript)
+                                        strTmpVDScriptXML = System.Text.Encoding.Default.GetString(ContentByteVDScript)
 
                                     Catch ex As Exception
 
@@ -351,13 +351,13 @@ Partial Public Class AddMovie
                             ' A failed download is retried once. If the retry also fails, the
                             ' biography stays empty.
                             ContentByteBio = MyWC.DownloadData(strDirectorUrl & "/bio")
-                            WebContentBio = Text.Encoding.Default.GetString(ContentByteBio)
+                            WebContentBio = System.Text.Encoding.Default.GetString(ContentByteBio)
                         Catch ExceptionBio As Exception
                             Try
                                 lblStatus.Text = Replace(Me.LocalizationString(10142), "%1", strTmpDirector) 'Director profile page is not accessible. Try again. " & strTmpDirector
                                 System.Windows.Forms.Application.DoEvents()
                                 ContentByteBio = MyWC.DownloadData(strDirectorUrl & "/bio")
-                                WebContentBio = Text.Encoding.Default.GetString(ContentByteBio)
+                                WebContentBio = System.Text.Encoding.Default.GetString(ContentByteBio)
                             Catch ExceptionBio2 As Exception
                             End Try
 
@@ -468,7 +468,7 @@ Partial Public Class AddMovie
                                         ' One retry, as for the director. Two failures give an
                                         ' empty biography entry.
                                         ContentByteBio = MyWC.DownloadData("http://www.imdb.com" & strTmpActorUrl & "/bio")
-                                        WebContentBio = Text.Encoding.Default.GetString(ContentByteBio)
+                                        WebContentBio = System.Text.Encoding.Default.GetString(ContentByteBio)
 
                                     Catch ExceptionBio As Exception
                                         Try
@@ -476,7 +476,7 @@ Partial Public Class AddMovie
                                             System.Windows.Forms.Application.DoEvents()
 
                                             ContentByteBio = MyWC.DownloadData("http://www.imdb.com" & strTmpActorUrl & "/bio")
-                                            WebContentBio = Text.Encoding.Default.GetString(ContentByteBio)
+                                            WebContentBio = System.Text.Encoding.Default.GetString(ContentByteBio)
                                         Catch ExceptionBio2 As Exception
 
                                         End Try

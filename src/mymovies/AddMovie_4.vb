@@ -192,7 +192,7 @@ Partial Public Class AddMovie
                                         ' quotes.
                                         If InStr(nvcNotes, "[ONLINELOCATION=") Then
                                             Dim lngStart As Long = InStr(nvcNotes, "[ONLINELOCATION=") + 17
-                                            Dim lngEnd As Long = InStr(lngStart, nvcNotes, "]") - 1
+                                            Dim lngEnd As Long = InStr(CInt(lngStart), nvcNotes, "]") - 1
                                             Dim nvcFolderTemp As String = Mid(nvcNotes, lngStart, lngEnd - lngStart)
 
                                             ' The title is marked online only when the folder

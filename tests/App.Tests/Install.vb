@@ -1,0 +1,89 @@
+' Lays out a fresh install folder for each test as the installer does (the build output's
+' settings, localization, images and a database made from mymovies.sql), points the registry's
+' InstallPath at it, and answers the program's message boxes.
+Imports System.Diagnostics
+
+Public Module Install
+    Private ReadOnly strBase As String = Path.GetDirectoryName(GetType(Install).Assembly.Location) & "/"
+
+    Sub New()
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Path.GetTempPath(), "mymovies-tests-registry-" & Process.GetCurrentProcess().Id))
+    End Sub
+
+    Public Function NewInstall() As String
+        Dim strInstall As String = Path.Combine(Path.GetTempPath(), "mymovies-" & Guid.NewGuid().ToString("N")) & "/"
+        For Each strFolder As String In {"Localization", "Images", "Covers", "Photos"}
+            Directory.CreateDirectory(strInstall & strFolder)
+        Next
+        For Each strFile As String In Directory.GetFiles(strBase, "*.*", SearchOption.AllDirectories)
+            Dim strName As String = strFile.Substring(strBase.Length)
+            If strName = "mymovies.exe.config" OrElse strName.StartsWith("Localization") OrElse strName.StartsWith("Images") Then File.Copy(strFile, strInstall & strName)
+        Next
+        Sql(strInstall, File.ReadAllText(strBase & "mymovies.sql"))
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\My Movies").SetValue("InstallPath", strInstall)
+        Return strInstall
+    End Function
+
+    ' Runs SQL on the install's database with the sqlite3 program and returns what it prints.
+    Public Function Sql(ByVal strInstall As String, ByVal strSql As String) As String
+        Dim objStart As New ProcessStartInfo("sqlite3", """" & strInstall & "mymovies.mdb""") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using objProcess As Process = Process.Start(objStart)
+            objProcess.StandardInput.Write(strSql)
+            objProcess.StandardInput.Close()
+            Dim strOutput As String = objProcess.StandardOutput.ReadToEnd()
+            objProcess.WaitForExit()
+            Return strOutput.Trim()
+        End Using
+    End Function
+
+    ' Runs AddMovie.Main as the program starts, calls objAction with the open form once it has
+    ' loaded and been activated, then closes it so that Main returns.
+    Public Sub RunMain(ByVal objAction As Action(Of mymovies.AddMovie))
+        Dim objError As Exception = Nothing
+        Dim objTimer As New Timer With {.Interval = 300}
+        AddHandler objTimer.Tick, Sub()
+                                      For Each frmOpen As Form In Application.OpenForms
+                                          If TypeOf frmOpen Is mymovies.AddMovie Then
+                                              objTimer.Stop()
+                                              Try
+                                                  objAction(frmOpen)
+                                              Catch ex As Exception
+                                                  objError = ex
+                                              End Try
+                                              frmOpen.Close()
+                                              Exit For
+                                          End If
+                                      Next
+                                  End Sub
+        objTimer.Start()
+        mymovies.AddMovie.Main()
+        objTimer.Dispose()
+        If objError IsNot Nothing Then Throw New Exception(objError.Message, objError)
+    End Sub
+End Module
+
+' Answers every message box the program shows while it is alive (Yes, or OK where there is no
+' Yes) and keeps their texts.
+Public Class Dialogs
+    Implements IDisposable
+    Public ReadOnly Messages As New List(Of String)
+    Private ReadOnly objTimer As New Timer With {.Interval = 100}
+
+    Public Sub New()
+        AddHandler objTimer.Tick, AddressOf Answer
+        objTimer.Start()
+    End Sub
+
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
+        For Each frmOpen As Form In New Collections.ArrayList(Application.OpenForms)
+            If frmOpen.GetType().Name = "MessageBoxForm" AndAlso frmOpen.Visible Then
+                Messages.Add(frmOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmOpen))
+                frmOpen.DialogResult = DialogResult.Yes
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        objTimer.Dispose()
+    End Sub
+End Class
