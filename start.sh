@@ -8,7 +8,7 @@ dotnet build stubs/Web/Web.vbproj -nologo -v q || exit 1
 install=$PWD/src/bin/Debug/net48/
 export MONO_IOMAP=all LANG=C.UTF-8 MONO_REGISTRY_PATH=${MONO_REGISTRY_PATH:-$HOME/.mymovies-registry}
 csharp -e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\\My Movies").SetValue("InstallPath", "'"$install"'");'
-port=${WEB_STUB_PORT:-8079}
+port=${WEBSTUB_PORT:-8079}
 mono stubs/Web/bin/Debug/net48/WebStub.exe "$port" & web=$!
 trap 'kill $web' EXIT
 export http_proxy=http://127.0.0.1:$port

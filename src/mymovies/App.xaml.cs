@@ -1,3 +1,6 @@
+using MyMovies.Services.ApiConnector;
+using MyMovies.Services.NavigationService;
+using MyMovies.Services.Parser;
 using MyMovies.Views;
 using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
@@ -11,6 +14,9 @@ namespace MyMovies
             // Loads App.xaml resources; this must run before any page that looks them up is
             // created.
             InitializeComponent();
+            DependencyService.Register<NavigationService>();
+            DependencyService.Register<ApiConnector>();
+            DependencyService.Register<Parser>();
 
             // The NavigationPage wrapper shows the "Home" title bar and holds the stack that
             // pushed pages return to.

@@ -1,13 +1,23 @@
 ' Lays out a fresh install folder for each test as the installer does (the build output's
 ' settings, localization, images and a database made from mymovies.sql), points the registry's
-' InstallPath at it, and answers the program's message boxes.
+' InstallPath at it, and answers the program's message boxes. The lookup web sites' stand-in runs
+' in-process on a free port, reached through http_proxy as the program is started with it.
 Imports System.Diagnostics
+
+' The forms of one test run on the message loop of its own thread: tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module Install
     Private ReadOnly strBase As String = Path.GetDirectoryName(GetType(Install).Assembly.Location) & "/"
 
     Sub New()
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Path.GetTempPath(), "mymovies-tests-registry-" & Process.GetCurrentProcess().Id))
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim intPort As Integer = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
+        objFree.Stop()
+        WebStub.Server.Start(intPort, strBase & "films.xml")
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & intPort)
     End Sub
 
     Public Function NewInstall() As String

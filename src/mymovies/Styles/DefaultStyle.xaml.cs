@@ -10,6 +10,7 @@ namespace MyMovies.Styles
         /// </summary>
         public DefaultStyle()
         {
+            InitializeComponent();
         }
     }
 }
