@@ -939,7 +939,7 @@ Public Class collection
                 If regSubKey3 Is Nothing Then regSubKey3 = regSubKey2.CreateSubKey("Handlers")
                 If Not regSubKey3 Is Nothing Then
 
-                    Dim regCustomMovies As RegistryKey = regSubKey.OpenSubKey("MyMovies", True)
+                    Dim regCustomMovies As RegistryKey = regSubKey3.OpenSubKey("MyMovies", True)
                     If regCustomMovies Is Nothing Then
                         regCustomMovies = regSubKey3.CreateSubKey("MyMovies")
                     End If
@@ -1001,7 +1001,7 @@ Public Class collection
                 regSubKey3 = regSubKey2.OpenSubKey("Handlers", True)
                 If Not regSubKey3 Is Nothing Then
 
-                    Dim regCustomMovies As RegistryKey = regSubKey.OpenSubKey("MyMovies", True)
+                    Dim regCustomMovies As RegistryKey = regSubKey3.OpenSubKey("MyMovies", True)
                     If Not regCustomMovies Is Nothing Then
                         regSubKey3.DeleteSubKeyTree("MyMovies")
                     End If
@@ -1385,7 +1385,7 @@ Public Class collection
                 createScmFromDb = sqlConnection.CreateCommand
                 createScmFromDb.Connection = sqlConnection
                 ' Counts distinct production years, not titles.
-                createScmFromDb.CommandText = "SELECT Count(intProductionYear) FROM (SELECT DISTINCT intProductionYear FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intId <> 0" & strOnlyOnline & ")"
+                createScmFromDb.CommandText = "SELECT Count(intProductionYear) FROM (SELECT DISTINCT intProductionYear FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & ")"
                 intCollectionItems = createScmFromDb.ExecuteScalar
                 sqlConnection.Close()
                 Return intCollectionItems
@@ -1621,7 +1621,7 @@ Public Class collection
         If bolOnlineOnly = True Then strOnlyOnline = strOnlyOnline & " AND tblTitles.bitOnline = True"
         If bolWatchedOnly = True Then strOnlyOnline = strOnlyOnline & " AND tblTitles.bitWatched = False"
 
-        ' Titles, Actors, Directors and Genres listings all return eleven columns in this order:
+        ' All listings return eleven columns in this order:
         ' id, name, image, width, height, online, offline number, rating, tagline, year,
         ' certification. The grid loop reads them by position.
         Select Case strViewMode
@@ -1670,7 +1670,7 @@ Public Class collection
                 createScmFromDb.CommandText = "SELECT DISTINCT tblGenres.intId, tblGenres.nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblGenres, tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intGenre = tblGenres.intId" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
 
             Case "Years"
-                createScmFromDb.CommandText = "SELECT DISTINCT intProductionYear As intID, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                createScmFromDb.CommandText = "SELECT DISTINCT intProductionYear As intID, intProductionYear As nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
 
         End Select
 
