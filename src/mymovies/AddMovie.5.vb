@@ -279,7 +279,7 @@ Partial Public Class AddMovie
                                 i = InStr(strTmpVDUrl, "=") + 1
                                 If i > 0 Then
                                     If InStr(i, strTmpVDUrl, "&") Then
-                                        k = InStr(i, strTmpVDUrl, "&") - 1
+                                        k = InStr(i, strTmpVDUrl, "&")
                                     Else
                                         k = Len(strTmpVDUrl) + 1
                                     End If

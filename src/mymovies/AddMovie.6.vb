@@ -21,6 +21,7 @@ Partial Public Class AddMovie
             lstActors.Items.Clear()
             aryActorUrls.Clear()
             aryActorCharacters.Clear()
+            aryActorBiographys.Clear()
 
             lblStatus.Text = LocalizationString(10061)
             ' Each DoEvents lets the status label repaint, because the blocking downloads would
@@ -299,7 +300,7 @@ Partial Public Class AddMovie
                                 intTitleStart = InStr(strEndSubstring, "=") + 1
 
                                 If InStr(intTitleStart, strEndSubstring, "&") <> 0 Then
-                                    intTitleEnd = InStr(intTitleStart, strEndSubstring, "&") - 1
+                                    intTitleEnd = InStr(intTitleStart, strEndSubstring, "&")
                                 Else
                                     ' Len + 1 makes the Mid length reach the last character.
                                     intTitleEnd = Len(strEndSubstring) + 1

@@ -14,6 +14,9 @@ Partial Public Class AddMovie
     ''' </summary>
     <STAThread()> _
     Public Shared Sub Main()
+        ' Mono's HttpUtility reads its encoder from the .config, whose appSettings holds the
+        ' restrictions element it doesn't know: the default encoder is set here instead.
+        System.Web.Util.HttpEncoder.Current = System.Web.Util.HttpEncoder.Default
         ' Run blocks in the message loop until this form closes, so closing it ends the program.
         System.Windows.Forms.Application.Run(New AddMovie)
     End Sub
