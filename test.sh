@@ -1,11 +1,11 @@
 #!/usr/bin/env bash
 # Builds everything and runs every test: mymovies.exe's (Visual Basic, xunit under Mono and Xvfb)
-# and the MyMovies app's (C#, dotnet test). Prints "N passed, N failed" and fails if a test fails.
+# and the MyMovies app's (C#, dotnet test). Xvfb runs a window manager, which activates the forms. Prints "N passed, N failed" and fails if a test fails.
 cd "$(dirname "$0")"
 export MONO_IOMAP=all LANG=C.UTF-8
 log=$(mktemp -d)
 dotnet build tests/App.Tests/App.Tests.vbproj -nologo -v q && dotnet build stubs/Host/Host.vbproj -nologo -v q &&
-  xvfb-run -a mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe tests/App.Tests/bin/Debug/net48/App.Tests.dll -noappdomain 2>&1 | tee "$log/vb"
+  xvfb-run -a sh -c 'openbox & sleep 1; exec mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe tests/App.Tests/bin/Debug/net48/App.Tests.dll -noappdomain' 2>&1 | tee "$log/vb"
 dotnet test tests/MyMovies.Tests -nologo 2>&1 | tee "$log/cs"
 vb=$(grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+' "$log/vb" | tail -1 | grep -oE '[0-9]+' | tr '\n' ' ')
 read -r total errors failed <<< "$vb"

@@ -785,7 +785,7 @@ Partial Public Class AddMovie
                         strNewThumb = "tmb" & strGuid & ".jpg"
                         strNewOnline = "onl" & strGuid & ".jpg"
                         strNewOut = "out" & strGuid & ".jpg"
-                        picCover.Image.Save(GetInstallPath() & "NewCovers\" & strNewCover, ImageFormat.Jpeg)
+                        picCover.Image.Save(GetInstallPath() & "NewCovers/" & strNewCover, ImageFormat.Jpeg)
 
                         Dim intWidth As Integer = picCover.Image.Width
                         Dim intHeight As Integer = picCover.Image.Height
@@ -811,7 +811,7 @@ Partial Public Class AddMovie
                         Dim objThumbGraphics As Graphics = Graphics.FromImage(objThumb)
                         objThumbGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objThumbGraphics.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
-                        objThumb.Save(GetInstallPath() & "NewCovers\" & strNewThumb, ImageFormat.Jpeg)
+                        objThumb.Save(GetInstallPath() & "NewCovers/" & strNewThumb, ImageFormat.Jpeg)
 
                         objThumb.Dispose()
 
@@ -821,8 +821,8 @@ Partial Public Class AddMovie
                         objGraphics.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
                         ' The 56 x 56 badge is drawn in the top-right corner. Its x position is
                         ' the thumbnail width minus 56.
-                        objGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images\Online.png"), intNewWidth - 56, 0, 56, 56)
-                        objBmp.Save(GetInstallPath() & "NewCovers\" & strNewOnline, ImageFormat.Jpeg)
+                        objGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images/Online.png"), intNewWidth - 56, 0, 56, 56)
+                        objBmp.Save(GetInstallPath() & "NewCovers/" & strNewOnline, ImageFormat.Jpeg)
 
                         objBmp.Dispose()
 
@@ -830,8 +830,8 @@ Partial Public Class AddMovie
                         Dim objGraphics2 As Graphics = Graphics.FromImage(objBmp2)
                         objGraphics2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objGraphics2.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
-                        objGraphics2.DrawImage(Image.FromFile(GetInstallPath() & "Images\Out.png"), intNewWidth - 56, 0, 56, 56)
-                        objBmp2.Save(GetInstallPath() & "NewCovers\" & strNewOut, ImageFormat.Jpeg)
+                        objGraphics2.DrawImage(Image.FromFile(GetInstallPath() & "Images/Out.png"), intNewWidth - 56, 0, 56, 56)
+                        objBmp2.Save(GetInstallPath() & "NewCovers/" & strNewOut, ImageFormat.Jpeg)
 
                         objBmp2.Dispose()
 

@@ -337,13 +337,13 @@ Partial Public Class AddMovie
                                         ' .gif tried before .jpg. They are always saved as JPEG
                                         ' under Photos, named by the database ID.
                                         If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".gif") Then
-                                            picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".gif")
+                                            picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcDirector & ".gif")
                                         ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".jpg") Then
-                                            picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".jpg")
+                                            picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcDirector & ".jpg")
                                         End If
                                         If Not picActor.Image Is Nothing Then
                                             'Save director image
-                                            picActor.Image.Save(GetInstallPath() & "Photos\Director" & intDirector & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                            picActor.Image.Save(GetInstallPath() & "Photos/Director" & intDirector & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                             Dim bytWidth As Integer = picActor.Image.Width
                                             Dim bytHeight As Integer = picActor.Image.Height
@@ -383,13 +383,13 @@ Partial Public Class AddMovie
                                                 picActor.Image = Nothing
 
                                                 If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".gif") Then
-                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".gif")
+                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcDirector & ".gif")
                                                 ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".jpg") Then
-                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".jpg")
+                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcDirector & ".jpg")
                                                 End If
                                                 If Not picActor.Image Is Nothing Then
                                                     'Save director image
-                                                    picActor.Image.Save(GetInstallPath() & "Photos\Director" & intDirector & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                                    picActor.Image.Save(GetInstallPath() & "Photos/Director" & intDirector & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                                     Dim bytWidth As Integer = picActor.Image.Width
                                                     Dim bytHeight As Integer = picActor.Image.Height
@@ -445,7 +445,7 @@ Partial Public Class AddMovie
                                     ' The cover is read from IMAGES\<ID>f.jpg, using the export ID
                                     ' of the record.
                                     If File.Exists(SelectImportFolder.SelectedPath & "\IMAGES\" & nvcImportId & "f.jpg") Then
-                                        picCover.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\IMAGES\" & nvcImportId & "f.jpg")
+                                        picCover.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/IMAGES/" & nvcImportId & "f.jpg")
                                         ' A new GUID is used for every import, even when the title
                                         ' already had a cover. The update below points the title
                                         ' at the new files, and the old ones become unreferenced
@@ -470,7 +470,7 @@ Partial Public Class AddMovie
 
                                         ' The full-size cover is written again as JPEG, whatever
                                         ' the source encoding.
-                                        picCover.Image.Save(GetInstallPath() & "Covers\" & nvcCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        picCover.Image.Save(GetInstallPath() & "Covers/" & nvcCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                         ' This fits the thumbnail inside a 100 x 140 box and keeps
                                         ' the aspect ratio. For example, 600 x 800 gives 6 > 5.71,
@@ -490,7 +490,7 @@ Partial Public Class AddMovie
 
                                         imgThumbnailGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
                                         imgThumbnailGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
-                                        imgThumbnail.Save(GetInstallPath() & "Covers\" & nvcThumbnailCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgThumbnail.Save(GetInstallPath() & "Covers/" & nvcThumbnailCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgThumbnail.Dispose()
 
                                         'Create onlineimage
@@ -501,8 +501,8 @@ Partial Public Class AddMovie
                                         imgOnlineGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
                                         ' The badge is drawn 56 x 56 in the top-right corner of
                                         ' the thumbnail.
-                                        imgOnlineGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images\Online.png"), bytNewCoverThumbnailWidth - 56, 0, 56, 56)
-                                        imgOnline.Save(GetInstallPath() & "Covers\" & nvcOnlineCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgOnlineGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images/Online.png"), bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                        imgOnline.Save(GetInstallPath() & "Covers/" & nvcOnlineCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgOnline.Dispose()
 
                                         'Create offlineimage
@@ -511,8 +511,8 @@ Partial Public Class AddMovie
 
                                         imgOutGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
                                         imgOutGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
-                                        imgOutGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images\Out.png"), bytNewCoverThumbnailWidth - 56, 0, 56, 56)
-                                        imgOut.Save(GetInstallPath() & "Covers\" & nvcOutCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgOutGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images/Out.png"), bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                        imgOut.Save(GetInstallPath() & "Covers/" & nvcOutCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgOut.Dispose()
 
                                         ' Only the bare GUID is stored, without prefix or
@@ -612,14 +612,14 @@ Partial Public Class AddMovie
                                                 picActor.Image = Nothing
 
                                                 If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".gif") Then
-                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".gif")
+                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcActor & ".gif")
                                                 ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".jpg") Then
-                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".jpg")
+                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcActor & ".jpg")
                                                 End If
 
                                                 If Not picActor.Image Is Nothing Then
                                                     'Save actor image
-                                                    picActor.Image.Save(GetInstallPath() & "Photos\Actor" & intActor & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                                    picActor.Image.Save(GetInstallPath() & "Photos/Actor" & intActor & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                                     Dim bytOldWidth As Integer = picActor.Image.Width
                                                     Dim bytOldHeight As Integer = picActor.Image.Height
@@ -651,13 +651,13 @@ Partial Public Class AddMovie
                                                 picActor.Image = Nothing
 
                                                 If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".gif") Then
-                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".gif")
+                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcActor & ".gif")
                                                 ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".jpg") Then
-                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".jpg")
+                                                    picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & nvcActor & ".jpg")
                                                 End If
                                                 If Not picActor.Image Is Nothing Then
                                                     'Save actor image
-                                                    picActor.Image.Save(GetInstallPath() & "Photos\Actor" & intActor & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                                    picActor.Image.Save(GetInstallPath() & "Photos/Actor" & intActor & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                                     Dim bytWidth As Integer = picActor.Image.Width
                                                     Dim bytHeight As Integer = picActor.Image.Height
@@ -742,10 +742,10 @@ Partial Public Class AddMovie
                     Dim nvcFile As String
 
                     For Each nvcFile In nvcFiles
-                        ' This keeps the name after the last backslash and drops the extension.
+                        ' This keeps the file name and drops the extension.
                         ' For example, "...\Covers\tmbXYZ.jpg" becomes "tmbXYZ" and then "XYZ"
                         ' below.
-                        Dim nvcCover As String = Microsoft.VisualBasic.Right(nvcFile, Len(nvcFile) - InStrRev(nvcFile, "\"))
+                        Dim nvcCover As String = Path.GetFileName(nvcFile)
                         nvcCover = Microsoft.VisualBasic.Left(nvcCover, InStrRev(nvcCover, ".") - 1)
 
                         ' Thumbnail, online and offline variants map back to the bare GUID of

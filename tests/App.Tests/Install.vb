@@ -47,13 +47,17 @@ Public Module Install
     End Function
 
     ' Runs AddMovie.Main as the program starts, calls objAction with the open form once it has
-    ' loaded and been activated, then closes it so that Main returns.
+    ' loaded and its first activation has run, then closes it so that Main returns.
     Public Sub RunMain(ByVal objAction As Action(Of mymovies.AddMovie))
         Dim objError As Exception = Nothing
         Dim objTimer As New Timer With {.Interval = 300}
+        Dim intTicks As Integer = 0
         AddHandler objTimer.Tick, Sub()
+                                      intTicks += 1
                                       For Each frmOpen As Form In Application.OpenForms
-                                          If TypeOf frmOpen Is mymovies.AddMovie Then
+                                          ' The form's first activation runs UpgradeDatabase, which shows message boxes
+                                          ' and pumps messages: the action waits (30 s at most) until it has run to its end.
+                                          If TypeOf frmOpen Is mymovies.AddMovie AndAlso (intTicks > 100 OrElse Not (GetType(mymovies.AddMovie).GetField("bolFirstLoad", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmOpen) OrElse New StackTrace().ToString().Contains("AddMovie_Activated"))) Then
                                               objTimer.Stop()
                                               Try
                                                   objAction(frmOpen)
