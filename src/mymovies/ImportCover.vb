@@ -39,10 +39,10 @@ Public Class ImportCover
 
         Dim myControl As Windows.Forms.Control
 
-        ' Reads the form that opened this dialog (its owner), and only its top-level controls.
+        ' Reads the form that is active when this dialog loads, and only its top-level controls.
         ' If both txtSearch and a selected cmbMovies are found, the later one in that Controls
         ' collection decides the search text.
-        For Each myControl In Owner.Controls
+        For Each myControl In Form.ActiveForm.Controls
             If TypeOf (myControl) Is TextBox Then
                 If myControl.Name = "txtSearch" Then
                     If myControl.Text <> "" Then
@@ -56,7 +56,7 @@ Public Class ImportCover
 
                     If cmbMoviesControl.SelectedIndex > -1 Then
                         Dim subControl As Windows.Forms.Control
-                        For Each subControl In Owner.Controls
+                        For Each subControl In Form.ActiveForm.Controls
                             If subControl.Name = "txtLocalTitle" Then
                                 txtSearch.Text = subControl.Text
                             End If
