@@ -109,7 +109,7 @@ Partial Public Class AddMovie
                                 lblStatus.Text = LocalizationString(10074)
                                 Application.DoEvents()
                                 objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & objDirector & ".jpg")
-                                picActor.Image = Image.FromFile(strRoot & "Photos\Director" & objDirector & ".jpg")
+                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & objDirector & ".jpg")
                                 Dim intImageHeight As Integer
                                 Dim intImageWidth As Integer
                                 intImageWidth = picActor.Image.Width
@@ -122,7 +122,7 @@ Partial Public Class AddMovie
                                 lblStatus.Text = LocalizationString(10074)
                                 Application.DoEvents()
                                 objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & objDirector & ".gif")
-                                picActor.Image = Image.FromFile(strRoot & "Photos\Director" & objDirector & ".gif")
+                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & objDirector & ".gif")
                                 Dim intImageHeight As Integer
                                 Dim intImageWidth As Integer
                                 intImageWidth = picActor.Image.Width
@@ -143,7 +143,7 @@ Partial Public Class AddMovie
                                 lblStatus.Text = LocalizationString(10074)
                                 Application.DoEvents()
                                 objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & objDirector & ".jpg")
-                                picActor.Image = Image.FromFile(strRoot & "Photos\Director" & objDirector & ".jpg")
+                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & objDirector & ".jpg")
                                 Dim intImageHeight As Integer
                                 Dim intImageWidth As Integer
                                 intImageWidth = picActor.Image.Width
@@ -191,12 +191,14 @@ Partial Public Class AddMovie
         If txtRating.Text = "" Then txtRating.Text = "0"
 
     'Cover
-        Dim strCover As String
-        strCover = Strings.Right(OpenCoverFile.FileName, Len(OpenCoverFile.FileName) - Len(GetInstallPath() & "/Covers"))
-        strCover = Strings.Left(strCover, Len(strCover) - 4)
+        Dim strCover As String = ""
+        If OpenCoverFile.FileName <> "" Then
+            strCover = Strings.Right(OpenCoverFile.FileName, Len(OpenCoverFile.FileName) - Len(GetInstallPath() & "/Covers"))
+            strCover = Strings.Left(strCover, Len(strCover) - 4)
+        End If
 
     'Update movie information in tblTitles
-        strSQL = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(Strings.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(Strings.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(Strings.Left(txtDirector.Text, 255)) & "', intDirector = " & objDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strDVDRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & objGenre & ", nvcFolder = '" & SecureSQL(Strings.Left(SelectVideoFolder.SelectedPath, 255)) & "', nvcCover = '" & SecureSQL(strCover) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(Strings.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(Strings.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(Strings.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & objCertification & ", nvcCertificationCause = '" & SecureSQL(Strings.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & objTitle & ";"
+        strSQL = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(Strings.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(Strings.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(Strings.Left(txtDirector.Text, 255)) & "', intDirector = " & objDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strDVDRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & objGenre & ", nvcFolder = '" & SecureSQL(Strings.Left(strFolder, 255)) & "', nvcCover = '" & SecureSQL(strCover) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(Strings.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(Strings.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(Strings.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & objCertification & ", nvcCertificationCause = '" & SecureSQL(Strings.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & objTitle & ";"
         cnMyMovies.Execute(strSQL)
 
     'Close database connection

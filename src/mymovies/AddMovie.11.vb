@@ -239,13 +239,14 @@ Partial Public Class AddMovie
                 End If
                 txtRating.Text = drDatabase.GetInt32(6)
                 txtRuntime.Text = drDatabase.GetInt32(7)
+                OpenCoverFile.FileName = ""
                 If Not drDatabase.IsDBNull(8) Then
                     If drDatabase.GetString(8) <> "" Then
                         ' nvcCover holds only the base name of the cover. A value of "123" loads
                         ' Covers\123.jpg from the install folder. An empty value or a missing file
                         ' clears the picture.
                         If File.Exists(GetInstallPath() & "Covers\" & drDatabase.GetString(8) & ".jpg") Then
-                            OpenCoverFile.FileName = GetInstallPath() & "Covers\" & drDatabase.GetString(8) & ".jpg"
+                            OpenCoverFile.FileName = GetInstallPath() & "Covers/" & drDatabase.GetString(8) & ".jpg"
                             Dim img As Image
                             ' Image.FromFile keeps the file open while the image is alive, which
                             ' is why the delete handler disposes the picture before removing cover

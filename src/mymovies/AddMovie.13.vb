@@ -53,7 +53,7 @@ Partial Public Class AddMovie
                         ' The prefix is added back in front of the extracted part to form the full
                         ' image address.
                         sCoverUrl = "http://a69.g.akamai.net/n/69/10688/v1/img5.allocine.fr/acmedia/medias/" & sCoverUrl
-                        picCover.Image = Image.FromStream(wcCover.OpenRead(sCoverUrl))
+                        picCover.Image = Image.FromStream(New IO.MemoryStream(wcCover.DownloadData(sCoverUrl)))
                     Catch exp As WebException
                     End Try
                 End If

@@ -19,13 +19,13 @@ Partial Public Class AddMovie
                 Dim strFolderName As String = OpenCoverFile.FileName
                 If strFolderName IsNot Nothing Then
                     If strFolderName <> "" Then
-                        ' Cuts the path at the last backslash to get the folder, so
-                        ' "C:\Movies\Alien\cover.jpg" gives "C:\Movies\Alien".
-                        strFolderName = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\") - 1)
+                        ' Cuts the path at the last slash to get the folder, so
+                        ' "C:/Movies/Alien/cover.jpg" gives "C:/Movies/Alien".
+                        strFolderName = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "/") - 1)
                     End If
                     If strFolderName <> "" Then
-                        ' Keeps only the last folder name, so "C:\Movies\Alien" gives "Alien".
-                        strFolderName = Mid(strFolderName, InStrRev(strFolderName, "\") + 1, Len(strFolderName) - InStrRev(strFolderName, "\"))
+                        ' Keeps only the last folder name, so "C:/Movies/Alien" gives "Alien".
+                        strFolderName = Mid(strFolderName, InStrRev(strFolderName, "/") + 1, Len(strFolderName) - InStrRev(strFolderName, "/"))
                     End If
                 Else
                     strFolderName = ""
@@ -49,9 +49,9 @@ Partial Public Class AddMovie
                     Dim strFileName As String = OpenCoverFile.FileName
                     If strFileName <> Nothing Then
                         If strFileName <> "" Then
-                            ' Unlike the search suggestion, this keeps the trailing backslash, so
-                            ' the folder dialog opens in "C:\Movies\Alien\".
-                            strFileName = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\"))
+                            ' Unlike the search suggestion, this keeps the trailing slash, so
+                            ' the folder dialog opens in "C:/Movies/Alien/".
+                            strFileName = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "/"))
                         End If
                     Else
                         strFileName = ""
@@ -82,7 +82,7 @@ Partial Public Class AddMovie
                             strFinalOut = "out" + strId + ".jpg"
                             ' The full-size copy is always stored as JPEG, whatever the source
                             ' format.
-                            picCover.Image.Save(GetInstallPath() & "Covers\" & strFinalCover, Imaging.ImageFormat.Jpeg)
+                            picCover.Image.Save(GetInstallPath() & "Covers/" & strFinalCover, Imaging.ImageFormat.Jpeg)
 
                             ' actualizar las caratulas a su tamaño indicado
                             Dim intImageWidth As Integer = 1
@@ -109,7 +109,7 @@ Partial Public Class AddMovie
                             Dim objGraphicThumbnail As Graphics = Graphics.FromImage(objBitmapThumbnail)
                             objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                            objBitmapThumbnail.Save(GetInstallPath() & "Covers\" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                            objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
                             objBitmapThumbnail.Dispose()
 
                             ' generar también la caratula con la marca de online
@@ -120,8 +120,8 @@ Partial Public Class AddMovie
                             ' The marker is drawn after the cover so the 56x56 mark sits on top,
                             ' flush with the top-right corner. A thumbnail narrower than 56 pixels
                             ' gives a negative x, and the mark is clipped at the left edge.
-                            objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), intImageWidth - 56, 0, 56, 56)
-                            objBitmapOnline.Save(GetInstallPath() & "Covers\" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                            objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
+                            objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
                             objBitmapOnline.Dispose()
 
                             ' generar también la caratula con la marca de offline
@@ -129,8 +129,8 @@ Partial Public Class AddMovie
                             Dim objGraphicOut As Graphics = Graphics.FromImage(objBitmapOut)
                             objGraphicOut.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                            objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), intImageWidth - 56, 0, 56, 56)
-                            objBitmapOut.Save(GetInstallPath() & "Covers\" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                            objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
+                            objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
                             objBitmapOut.Dispose()
 
                             ' From here on, reads of OpenCoverFile.FileName get the copy in Covers
@@ -154,9 +154,6 @@ Partial Public Class AddMovie
                         If IsNumeric(strDiscNumber) Then
                             ' CInt rounds fractional input, so "3.7" becomes disc 4.
                             intDiscNumber = CInt(strDiscNumber)
-                            ' In this branch covers are written only when OpenCoverFile.FileName
-                            ' is Nothing. Otherwise the title is added with no new cover files.
-                            If OpenCoverFile.FileName Is Nothing Then
                                 If picCover.Image IsNot Nothing Then
                                     Dim strFinalCover As String
                                     Dim strId As String
@@ -171,7 +168,7 @@ Partial Public Class AddMovie
 
                                     Dim strFinalOut As String
                                     strFinalOut = "out" + strId + ".jpg"
-                                    picCover.Image.Save(GetInstallPath() & "Covers\" & strFinalCover, Imaging.ImageFormat.Jpeg)
+                                    picCover.Image.Save(GetInstallPath() & "Covers/" & strFinalCover, Imaging.ImageFormat.Jpeg)
 
                                     ' actualizar las caratulas a su tamaño indicado
                                     Dim intImageWidth As Integer = 1
@@ -190,7 +187,7 @@ Partial Public Class AddMovie
                                     Dim objGraphicThumbnail As Graphics = Graphics.FromImage(objBitmapThumbnail)
                                     objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                                     objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                                    objBitmapThumbnail.Save(GetInstallPath() & "Covers\" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                                    objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
                                     objBitmapThumbnail.Dispose()
 
                                     ' generar también la caratula con la marca de online
@@ -198,8 +195,8 @@ Partial Public Class AddMovie
                                     Dim objGraphicOnline As Graphics = Graphics.FromImage(objBitmapOnline)
                                     objGraphicOnline.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                                     objGraphicOnline.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                                    objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), intImageWidth - 56, 0, 56, 56)
-                                    objBitmapOnline.Save(GetInstallPath() & "Covers\" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                                    objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
+                                    objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
                                     objBitmapOnline.Dispose()
 
                                     ' generar también la caratula con la marca de offline
@@ -207,13 +204,12 @@ Partial Public Class AddMovie
                                     Dim objGraphicOut As Graphics = Graphics.FromImage(objBitmapOut)
                                     objGraphicOut.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                                     objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                                    objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), intImageWidth - 56, 0, 56, 56)
-                                    objBitmapOut.Save(GetInstallPath() & "Covers\" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                                    objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
+                                    objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
                                     objBitmapOut.Dispose()
 
                                     OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strFinalCover
                                 End If
-                            End If
 
                             AddTitle(Nothing, intDiscNumber)
                         Else
@@ -243,7 +239,7 @@ Partial Public Class AddMovie
 
                         Dim strFinalOut As String
                         strFinalOut = "out" + strId + ".jpg"
-                        picCover.Image.Save(GetInstallPath() & "Covers\" & strFinalCover, Imaging.ImageFormat.Jpeg)
+                        picCover.Image.Save(GetInstallPath() & "Covers/" & strFinalCover, Imaging.ImageFormat.Jpeg)
 
                         ' actualizar las caratulas a su tamaño indicado
                         Dim intImageWidth As Integer = 1
@@ -262,7 +258,7 @@ Partial Public Class AddMovie
                         Dim objGraphicThumbnail As Graphics = Graphics.FromImage(objBitmapThumbnail)
                         objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                        objBitmapThumbnail.Save(GetInstallPath() & "Covers\" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                        objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
                         objBitmapThumbnail.Dispose()
 
                         ' generar también la caratula con la marca de online
@@ -270,8 +266,8 @@ Partial Public Class AddMovie
                         Dim objGraphicOnline As Graphics = Graphics.FromImage(objBitmapOnline)
                         objGraphicOnline.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objGraphicOnline.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                        objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), intImageWidth - 56, 0, 56, 56)
-                        objBitmapOnline.Save(GetInstallPath() & "Covers\" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                        objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
+                        objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
                         objBitmapOnline.Dispose()
 
                         ' generar también la caratula con la marca de offline
@@ -279,8 +275,8 @@ Partial Public Class AddMovie
                         Dim objGraphicOut As Graphics = Graphics.FromImage(objBitmapOut)
                         objGraphicOut.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                        objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), intImageWidth - 56, 0, 56, 56)
-                        objBitmapOut.Save(GetInstallPath() & "Covers\" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                        objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
+                        objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
                         objBitmapOut.Dispose()
 
                         OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strFinalCover
@@ -300,8 +296,6 @@ Partial Public Class AddMovie
                         ' Same rounding as when adding, so "2.6" becomes disc 3.
                         intDiscNumber = CInt(strDiscNumber)
 
-                        ' Unlike the add branch, covers are saved whenever an image is loaded,
-                        ' without checking OpenCoverFile.FileName.
                         If picCover.Image IsNot Nothing Then
                             Dim strFinalCover As String
                             Dim strId As String
@@ -316,7 +310,7 @@ Partial Public Class AddMovie
 
                             Dim strFinalOut As String
                             strFinalOut = "out" + strId + ".jpg"
-                            picCover.Image.Save(GetInstallPath() & "Covers\" & strFinalCover, Imaging.ImageFormat.Jpeg)
+                            picCover.Image.Save(GetInstallPath() & "Covers/" & strFinalCover, Imaging.ImageFormat.Jpeg)
 
                             ' actualizar las caratulas a su tamaño indicado
                             Dim intImageWidth As Integer = 1
@@ -335,7 +329,7 @@ Partial Public Class AddMovie
                             Dim objGraphicThumbnail As Graphics = Graphics.FromImage(objBitmapThumbnail)
                             objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                            objBitmapThumbnail.Save(GetInstallPath() & "Covers\" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                            objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
                             objBitmapThumbnail.Dispose()
 
                             ' generar también la caratula con la marca de online
@@ -343,8 +337,8 @@ Partial Public Class AddMovie
                             Dim objGraphicOnline As Graphics = Graphics.FromImage(objBitmapOnline)
                             objGraphicOnline.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicOnline.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                            objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), intImageWidth - 56, 0, 56, 56)
-                            objBitmapOnline.Save(GetInstallPath() & "Covers\" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                            objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
+                            objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
                             objBitmapOnline.Dispose()
 
                             ' generar también la caratula con la marca de offline
@@ -352,8 +346,8 @@ Partial Public Class AddMovie
                             Dim objGraphicOut As Graphics = Graphics.FromImage(objBitmapOut)
                             objGraphicOut.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
-                            objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), intImageWidth - 56, 0, 56, 56)
-                            objBitmapOut.Save(GetInstallPath() & "Covers\" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                            objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
+                            objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
                             objBitmapOut.Dispose()
 
                             OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strFinalCover

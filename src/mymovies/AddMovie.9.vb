@@ -191,10 +191,10 @@ Partial Public Class AddMovie
 									System.Windows.Forms.Application.DoEvents()
 									' picActor serves as a holder for the download, so the
 									' displayed picture is replaced.
-									picActor.Image = System.Drawing.Image.FromStream(wc.OpenRead(strPreImage))
+									picActor.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(wc.DownloadData(strPreImage)))
 									' The file is named after the new ID, so each director gets a
 									' separate Photos file.
-									picActor.Image.Save(strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+									picActor.Image.Save(strInstallPath & "Photos/" & "Director" & CStr(intDirector) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 									intImageWidth = picActor.Image.Width
 									intImageHeight = picActor.Image.Height
 									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".jpg', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
@@ -202,8 +202,8 @@ Partial Public Class AddMovie
 								ElseIf Mid(strPreImage, Len(strPreImage) - 2, 3) = "gif" Then ' If extension is gif
 									lblStatus.Text = "Getting director image..."
 									System.Windows.Forms.Application.DoEvents()
-									picActor.Image = System.Drawing.Image.FromStream(wc.OpenRead(strPreImage))
-									picActor.Image.Save(strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".gif", System.Drawing.Imaging.ImageFormat.Gif)
+									picActor.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(wc.DownloadData(strPreImage)))
+									picActor.Image.Save(strInstallPath & "Photos/" & "Director" & CStr(intDirector) & ".gif", System.Drawing.Imaging.ImageFormat.Gif)
 									intImageWidth = picActor.Image.Width
 									intImageHeight = picActor.Image.Height
 									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".gif', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
@@ -230,8 +230,8 @@ Partial Public Class AddMovie
 								If Mid(strImage, Len(strImage) - 2, 3) = "jpg" Then
 									lblStatus.Text = "Getting director image..."
 									System.Windows.Forms.Application.DoEvents()
-									picActor.Image = System.Drawing.Image.FromStream(wc.OpenRead(strImage))
-									picActor.Image.Save(strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+									picActor.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(wc.DownloadData(strImage)))
+									picActor.Image.Save(strInstallPath & "Photos/" & "Director" & CStr(intDirector) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 									intImageWidth = picActor.Image.Width
 									intImageHeight = picActor.Image.Height
 									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".jpg', nvcImageUrl = '" & SecureSQL(strImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
@@ -315,7 +315,7 @@ Partial Public Class AddMovie
 		End If
 		
 		'Let's write everything to the database. First, the title
-		strSQL = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, " & "intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, " & "intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause)" & " VALUES ('" & SecureSQL(Microsoft.VisualBasic.Left(txtLocalTitle.Text, 255)) & "','" & SecureSQL(Microsoft.VisualBasic.Left(txtOriginalTitle.Text, 255)) & "','" & SecureSQL(txtDescription.Text) & "','" & SecureSQL(Microsoft.VisualBasic.Left(txtDirector.Text, 255)) & "'," & intDirector & "," & CInt(txtProductionYear.Text) & ", " & strVideoDVDRelease & ", " & Val(txtRating.Text).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & Val(txtRuntime.Text).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & intGenre & ", '" & SecureSQL(Microsoft.VisualBasic.Left(SelectVideoFolder.SelectedPath, 255)) & "', '" & SecureSQL(strCover) & "', " & intCoverWidth & ", " & intCoverHeight & ", '" & SecureSQL(Microsoft.VisualBasic.Left(txtUrl.Text, 255)) & "', '" & SecureSQL(Microsoft.VisualBasic.Left(txtTrailerUrl.Text, 255)) & "', " & rbtOnline.Checked & "," & intDiscNumber & ",'" & SecureSQL(Microsoft.VisualBasic.Left(txtTagLine.Text, 255)) & "', " & chkWatched.Checked & "," & intCert & ", '" & SecureSQL(Microsoft.VisualBasic.Left(txtMPAARatingCause.Text, 255)) & "')"
+		strSQL = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, " & "intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, " & "intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause)" & " VALUES ('" & SecureSQL(Microsoft.VisualBasic.Left(txtLocalTitle.Text, 255)) & "','" & SecureSQL(Microsoft.VisualBasic.Left(txtOriginalTitle.Text, 255)) & "','" & SecureSQL(txtDescription.Text) & "','" & SecureSQL(Microsoft.VisualBasic.Left(txtDirector.Text, 255)) & "'," & intDirector & "," & CInt(txtProductionYear.Text) & ", " & strVideoDVDRelease & ", " & Val(txtRating.Text).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & Val(txtRuntime.Text).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & intGenre & ", '" & SecureSQL(Microsoft.VisualBasic.Left(strFolder, 255)) & "', '" & SecureSQL(strCover) & "', " & intCoverWidth & ", " & intCoverHeight & ", '" & SecureSQL(Microsoft.VisualBasic.Left(txtUrl.Text, 255)) & "', '" & SecureSQL(Microsoft.VisualBasic.Left(txtTrailerUrl.Text, 255)) & "', " & rbtOnline.Checked & "," & intDiscNumber & ",'" & SecureSQL(Microsoft.VisualBasic.Left(txtTagLine.Text, 255)) & "', " & chkWatched.Checked & "," & intCert & ", '" & SecureSQL(Microsoft.VisualBasic.Left(txtMPAARatingCause.Text, 255)) & "')"
 		
 		' Text fields are cut to 255 characters, but the description is not. Val stops at the
 		' first non-numeric character and always uses "." as the decimal point: "7.5/10" gives
@@ -402,8 +402,8 @@ Partial Public Class AddMovie
 										If Mid(strPreImage, Len(strPreImage) - 2, 3) = "jpg" Then ' If extension is jpg
 											lblStatus.Text = Replace(Replace(LocalizationString(10070), "%1", CStr(i + 1)), "%2", CStr(lstActors.Items.Count)) 'Getting actor image (" & i+1 & " of " & lstActors.Items.Count & ")...
 											System.Windows.Forms.Application.DoEvents()
-											picActor.Image = System.Drawing.Image.FromStream(wc.OpenRead(strPreImage))
-											picActor.Image.Save(strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+											picActor.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(wc.DownloadData(strPreImage)))
+											picActor.Image.Save(strInstallPath & "Photos/" & "Actor" & CStr(intActor) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 											intImageWidth = picActor.Image.Width
 											intImageHeight = picActor.Image.Height
 											strSQLImage = "UPDATE tblActors SET nvcImage = '" & strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".jpg', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
@@ -411,8 +411,8 @@ Partial Public Class AddMovie
 										ElseIf Mid(strPreImage, Len(strPreImage) - 2, 3) = "gif" Then ' If extension is gif
 											lblStatus.Text = Replace(Replace(LocalizationString(10070), "%1", CStr(i + 1)), "%2", CStr(lstActors.Items.Count)) 'Getting actor image (" & i+1 & " of " & lstActors.Items.Count & ")...
 											System.Windows.Forms.Application.DoEvents()
-											picActor.Image = System.Drawing.Image.FromStream(wc.OpenRead(strPreImage))
-											picActor.Image.Save(strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".gif", System.Drawing.Imaging.ImageFormat.Gif)
+											picActor.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(wc.DownloadData(strPreImage)))
+											picActor.Image.Save(strInstallPath & "Photos/" & "Actor" & CStr(intActor) & ".gif", System.Drawing.Imaging.ImageFormat.Gif)
 											intImageWidth = picActor.Image.Width
 											intImageHeight = picActor.Image.Height
 											strSQLImage = "UPDATE tblActors SET nvcImage = '" & strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".gif', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
@@ -432,8 +432,8 @@ Partial Public Class AddMovie
 										If Mid(strImage, Len(strImage) - 2, 3) = "jpg" Then
 											lblStatus.Text = Replace(Replace(LocalizationString(10070), "%1", CStr(i + 1)), "%2", CStr(lstActors.Items.Count)) 'Getting actor image (" & i+1 & " of " & lstActors.Items.Count & ")...
 											System.Windows.Forms.Application.DoEvents()
-											picActor.Image = System.Drawing.Image.FromStream(wc.OpenRead(strImage))
-											picActor.Image.Save(strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+											picActor.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(wc.DownloadData(strImage)))
+											picActor.Image.Save(strInstallPath & "Photos/" & "Actor" & CStr(intActor) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 											intImageWidth = picActor.Image.Width
 											intImageHeight = picActor.Image.Height
 											strSQLImage = "UPDATE tblActors SET nvcImage = '" & strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".jpg', nvcImageUrl = '" & SecureSQL(strImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)

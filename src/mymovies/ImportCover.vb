@@ -247,7 +247,7 @@ Public Class ImportCover
 
                 lblStatus.Text = LocalizationString(10132)
                 Application.DoEvents()
-                picCover.Image = Image.FromStream(objWebClient.OpenRead(Mid(strData, intAmazonId, i - intAmazonId)))
+                picCover.Image = Image.FromStream(New IO.MemoryStream(objWebClient.DownloadData(Mid(strData, intAmazonId, i - intAmazonId))))
                 lblStatus.Text = LocalizationString(10133)
                 Application.DoEvents()
             Else
