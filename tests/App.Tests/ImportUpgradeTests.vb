@@ -5,42 +5,6 @@ Imports System.Linq
 Public Class ImportUpgradeTests
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
-    ' Answers the import's file dialog by typing the file name and pressing Open, and its folder
-    ' dialog by choosing the folder and pressing OK.
-    Private Class Picks
-        Implements IDisposable
-        Private ReadOnly objTimer As New Timer With {.Interval = 100}
-
-        Public Sub New(ByVal strFile As String, ByVal strFolder As String)
-            AddHandler objTimer.Tick, Sub()
-                                          For Each frmOpen As Form In New Collections.ArrayList(Application.OpenForms)
-                                              If frmOpen.GetType().Name <> "DialogForm" OrElse Not frmOpen.Visible Then Continue For
-                                              Dim objDialog As Object = frmOpen.GetType().GetField("owner", Flags).GetValue(frmOpen)
-                                              If TypeOf objDialog Is FileDialog Then
-                                                  Field(objDialog, "fileNameComboBox").Text = strFile
-                                                  Field(objDialog, "openSaveButton").PerformClick()
-                                              Else
-                                                  objDialog.SelectedPath = strFolder
-                                                  Field(objDialog, "okButton").PerformClick()
-                                              End If
-                                          Next
-                                      End Sub
-            objTimer.Start()
-        End Sub
-
-        Private Shared Function Field(ByVal obj As Object, ByVal strName As String) As Object
-            Dim objType As Type = obj.GetType()
-            While objType.GetField(strName, Flags) Is Nothing
-                objType = objType.BaseType
-            End While
-            Return objType.GetField(strName, Flags).GetValue(obj)
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            objTimer.Dispose()
-        End Sub
-    End Class
-
     Private Shared Sub Jpeg(ByVal strFile As String, ByVal intWidth As Integer, ByVal intHeight As Integer)
         Using bmpNew As New Bitmap(intWidth, intHeight)
             bmpNew.Save(strFile, Imaging.ImageFormat.Jpeg)
@@ -92,7 +56,7 @@ Public Class ImportUpgradeTests
         Const Titles As String = "SELECT nvcLocalTitle, nvcImportId, g.nvcName, nvcDirector, c.nvcName, intCoverWidth, intCoverHeight FROM tblTitles t LEFT JOIN tblGenres g ON g.intID = t.intGenre LEFT JOIN tblCertifications c ON c.intID = t.intCertification ORDER BY 1;"
         Const Cast As String = "SELECT t.nvcLocalTitle, a.nvcName, nvcCharacter FROM tblTitleActor ta, tblTitles t, tblActors a WHERE t.intId = ta.intTitle AND a.intID = ta.intActor ORDER BY 1, 2;"
         RunMain(Sub(frm)
-                    Using objDialogs As New Dialogs, objPicks As New Picks(strExport, strProfiler)
+                    Using objDialogs As New Dialogs, objAnswers As New Answers(strExport, strProfiler, strExport, strProfiler)
                         frm.btnImport.PerformClick()
                         Assert.Equal({"Alien|||||0|0", "Brazil|0001|Drama|Ingrid Holm|R|200|280", "Night Train|0002|Thriller|Julien Moreau|PG-13|280|200"}, Rows(strInstall, Titles))
                         Assert.Equal({"Brazil|Anna Berg|Jill", "Brazil|Peter Lang|Sam", "Night Train|Peter Lang|Conductor", "Night Train|Tom Becker|Guard"}, Rows(strInstall, Cast))
@@ -125,7 +89,7 @@ Public Class ImportUpgradeTests
         File.WriteAllText(strInstall & "export.xml", "<Collection>" & Dvd("0001", "Brazil", "Owned", "15", "Ingrid Holm", "Drama") & "</Collection>")
         Using objDialogs As New Dialogs
             RunMain(Sub(frm)
-                        Using New Picks(strInstall & "export.xml", strInstall & "Photos")
+                        Using New Answers(strInstall & "export.xml", strInstall & "Photos")
                             frm.btnImport.PerformClick()
                         End Using
                     End Sub)

@@ -1,6 +1,6 @@
 ' Lays out a fresh install folder for each test as the installer does (the build output's
 ' settings, localization, images and a database made from mymovies.sql), points the registry's
-' InstallPath at it, and answers the program's message boxes. The lookup web sites' stand-in runs
+' InstallPath at it, and answers the program's message boxes and dialogs. The lookup web sites' stand-in runs
 ' in-process on a free port, reached through http_proxy as the program is started with it.
 Imports System.Diagnostics
 
@@ -93,6 +93,55 @@ Public Class Dialogs
             If frmOpen.GetType().Name = "MessageBoxForm" AndAlso frmOpen.Visible Then
                 Messages.Add(frmOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmOpen))
                 frmOpen.DialogResult = DialogResult.Yes
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        objTimer.Dispose()
+    End Sub
+End Class
+
+' Answers the program's file, folder and input dialogs in turn as the user would: types the file
+' name and presses Open, selects the folder (as the tree's selection does; Mono's tree only reaches
+' folders under the Desktop) and presses OK, types the text and presses OK.
+Public Class Answers
+    Implements IDisposable
+    Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+    Private ReadOnly objAnswers As New Queue(Of String)
+    Private ReadOnly objTimer As New Timer With {.Interval = 100}
+
+    Public Sub New(ByVal ParamArray aryAnswers As String())
+        Array.ForEach(aryAnswers, AddressOf objAnswers.Enqueue)
+        AddHandler objTimer.Tick, AddressOf Answer
+        objTimer.Start()
+    End Sub
+
+    Private Shared Function Field(ByVal obj As Object, ByVal strName As String) As Object
+        Dim objType As Type = obj.GetType()
+        While objType.GetField(strName, Flags) Is Nothing
+            objType = objType.BaseType
+        End While
+        Return objType.GetField(strName, Flags).GetValue(obj)
+    End Function
+
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
+        For Each frmOpen As Form In New Collections.ArrayList(Application.OpenForms)
+            If objAnswers.Count = 0 OrElse Not frmOpen.Visible Then Continue For
+            If frmOpen.GetType().Name = "DialogForm" Then
+                Dim objDialog As Object = Field(frmOpen, "owner")
+                If TypeOf objDialog Is FileDialog Then
+                    Field(objDialog, "fileNameComboBox").Text = objAnswers.Dequeue()
+                    Field(objDialog, "openSaveButton").PerformClick()
+                Else
+                    objDialog.SelectedPath = objAnswers.Dequeue()
+                    Field(objDialog, "okButton").PerformClick()
+                End If
+            ElseIf frmOpen.GetType() Is GetType(Form) Then
+                For Each ctlInput As Control In frmOpen.Controls
+                    If TypeOf ctlInput Is TextBox Then ctlInput.Text = objAnswers.Dequeue()
+                Next
+                frmOpen.AcceptButton.PerformClick()
             End If
         Next
     End Sub
