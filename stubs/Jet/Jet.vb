@@ -10,8 +10,6 @@ Imports Mono.Data.Sqlite
 Namespace System.Data.OleDb
 
     Public Class OleDbConnection
-        Implements IDisposable
-
         Private ReadOnly strFile As String
         Friend objSqlite As SqliteConnection
 
@@ -28,10 +26,6 @@ Namespace System.Data.OleDb
         Public Sub Close()
             If objSqlite IsNot Nothing Then objSqlite.Dispose()
             objSqlite = Nothing
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
         End Sub
 
         Public Function CreateCommand() As OleDbCommand

@@ -13,7 +13,6 @@ Imports System.Xml
 Namespace WebStub
 Public Class Server
     Private Const Akamai As String = "http://a69.g.akamai.net/n/69/10688/v1/img5.allocine.fr/acmedia/"
-    Private Shared objListener As TcpListener
     Private Shared xmlData As XmlDocument
     Private Shared bytJpeg() As Byte
 
@@ -33,15 +32,9 @@ Public Class Server
         Dim objNew As New TcpListener(IPAddress.Loopback, port)
         objNew.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         objNew.Start()
-        objListener = objNew
         Dim thrListen As New Thread(Sub() Listen(objNew))
         thrListen.IsBackground = True
         thrListen.Start()
-    End Sub
-
-    Public Shared Sub [Stop]()
-        If objListener IsNot Nothing Then objListener.Stop()
-        objListener = Nothing
     End Sub
 
     Private Shared Sub Listen(ByVal objFrom As TcpListener)
