@@ -101,6 +101,7 @@ Namespace mymovies
             '
             'lstResults
             '
+            Me.lstResults.BackColor = System.Drawing.SystemColors.Window
             Me.lstResults.Location = New System.Drawing.Point(8, 88)
             Me.lstResults.Name = "lstResults"
             Me.lstResults.Size = New System.Drawing.Size(456, 43)
@@ -354,6 +355,7 @@ Namespace mymovies
             '
             'lstActors
             '
+            Me.lstActors.BackColor = System.Drawing.SystemColors.Window
             Me.lstActors.Location = New System.Drawing.Point(520, 232)
             Me.lstActors.Name = "lstActors"
             Me.lstActors.Size = New System.Drawing.Size(240, 212)

@@ -67,6 +67,7 @@ Partial Class ImportCover
         '
         'lstResults
         '
+        Me.lstResults.BackColor = System.Drawing.SystemColors.Window
         Me.lstResults.Location = New System.Drawing.Point(8, 48)
         Me.lstResults.Name = "lstResults"
         Me.lstResults.Size = New System.Drawing.Size(160, 173)

@@ -742,11 +742,12 @@ Public Class collection
                 Try
                     If Directory.Exists(strFolder) Then
                         ' For extenders only the first avi, mpg, mpeg, dvr-ms or wmv file is
-                        ' returned, in the order Directory.GetFiles gives. DVD folders, playlists
+                        ' returned, in name order. DVD folders, playlists
                         ' and images are not considered.
                         If bolExtender Then
 
                             Dim arrFiles() As String = Directory.GetFiles(strFolder)
+                            Array.Sort(arrFiles)
 
                             Dim strFile As String
                             For Each strFile In arrFiles
@@ -801,6 +802,7 @@ Public Class collection
                             ' files. Once written, that playlist is returned on later calls even
                             ' if the videos change.
                             Dim arrFiles() As String = Directory.GetFiles(strFolder)
+                            Array.Sort(arrFiles)
 
                             Dim strFile As String
                             For Each strFile In arrFiles
@@ -1416,9 +1418,9 @@ Public Class collection
             intMaxRestriction = 10
         End If
 
-        ' The count always applies the certification limit, whatever bolRestricted is. The loop
+        ' The count applies the certification limit when bolRestricted is True. The loop
         ' below reads only that many rows.
-        intCollectionItems = GetSearchCollectionItems(strSearchMode, strSearchString)
+        intCollectionItems = GetSearchCollectionItems(strSearchMode, strSearchString, bolRestricted)
 
         ' A fixed single column. Element ids start at item2, and nav up always targets element 1.
         Dim intColumns As Integer = 1

@@ -103,6 +103,7 @@ Public Class CollectionTests
         Assert.Equal("2", Ids(objCollection.GetFocusTable("Titles", "tblTitles.intId", "", "", "", 4, 2)))
         Assert.Equal("3,2,1", Ids(objCollection.GetFocusTable("Titles", "tblTitles.intId DESC", "", "LastAdded", "", 4, 2, False, False, False)))
         Assert.Equal(0, objCollection.GetSearchCollectionItems("Titles", "Brazil"))
+        Assert.Equal("2,1,3", Ids(objCollection.GetFocusSearchTable("Titles", "", False)))
     End Sub
 
     <Fact>
@@ -117,14 +118,14 @@ Public Class CollectionTests
     <Fact>
     Public Sub FindsAVideoMountsAnImageAndStartsThePlayer()
         Dim strMovies As String = strInstall & "Movies/"
-        For Each strFile As String In {"Dvd/VIDEO_TS/VTS_01_1.VOB", "Parts/a.avi", "Parts/b.mpg", "Parts/notes.txt", "Image/film.iso", "Image/film.avi", "One/film.wmv", "Empty/notes.txt"}
+        For Each strFile As String In {"Dvd/VIDEO_TS/VTS_01_1.VOB", "Parts/Film CD1.avi", "Parts/Film CD2.avi", "Parts/Film CD3.mpg", "Parts/notes.txt", "Image/film.iso", "Image/film.avi", "One/film.wmv", "Empty/notes.txt"}
             Directory.CreateDirectory(Path.GetDirectoryName(strMovies & strFile))
             File.WriteAllText(strMovies & strFile, "")
         Next
         Sql(strInstall, "INSERT INTO tblTitles (intId, nvcFolder) VALUES (10, '" & strMovies & "Dvd'), (11, '" & strMovies & "Parts'), (12, '" & strMovies & "Image'), (13, '" & strMovies & "One'), (14, '" & strMovies & "Gone'), (15, ''), (16, '" & strMovies & "Empty');")
         Assert.Equal(strMovies & "Dvd\VIDEO_TS", objCollection.GetFirstCompatibleVideo("10", "False", "False"))
         Assert.Equal(strMovies & "Parts\mymovies.wpl", objCollection.GetFirstCompatibleVideo("11", "False", "False"))
-        Assert.Matches("^<\?wpl .*<seq>(<media src=""" & strMovies & "Parts/[ab]\.(avi|mpg)""/>){2}</seq>", File.ReadAllText(strMovies & "Parts/mymovies.wpl"))
+        Assert.Matches("^<\?wpl .*<seq><media src=""" & strMovies & "Parts/Film CD1\.avi""/><media src=""" & strMovies & "Parts/Film CD2\.avi""/><media src=""" & strMovies & "Parts/Film CD3\.mpg""/></seq>", File.ReadAllText(strMovies & "Parts/mymovies.wpl"))
         Assert.Equal({strMovies & "Image/film.iso", strMovies & "Image/film.avi", strMovies & "One/film.wmv", "-2|The folder " & strMovies & "Gone was not found.", "-4", "", "-5"},
                      {objCollection.GetFirstCompatibleVideo("12", "False", "False"), objCollection.GetFirstCompatibleVideo("12", "True", "False"), objCollection.GetFirstCompatibleVideo("13", "False", "False"), objCollection.GetFirstCompatibleVideo("14", "False", "False"), objCollection.GetFirstCompatibleVideo("15", "False", "False"), objCollection.GetFirstCompatibleVideo("16", "False", "False"), objCollection.GetFirstCompatibleVideo("99", "False", "False")})
 
