@@ -131,8 +131,17 @@ Public Class Answers
             If frmOpen.GetType().Name = "DialogForm" Then
                 Dim objDialog As Object = Field(frmOpen, "owner")
                 If TypeOf objDialog Is FileDialog Then
-                    Field(objDialog, "fileNameComboBox").Text = objAnswers.Dequeue()
-                    Field(objDialog, "openSaveButton").PerformClick()
+                    ' Mono's file view makes thumbnails of the folder's images on a thread that holds
+                    ' a lock while it waits for this one, and Open takes that lock: answer once it is free.
+                    Dim objCreator As Object = Field(Field(objDialog, "mwfFileView"), "thumbCreator")
+                    Dim objLock As Object = If(objCreator Is Nothing, New Object, Field(objCreator, "lockobject"))
+                    If Not Threading.Monitor.TryEnter(objLock) Then Continue For
+                    Try
+                        Field(objDialog, "fileNameComboBox").Text = objAnswers.Dequeue()
+                        Field(objDialog, "openSaveButton").PerformClick()
+                    Finally
+                        Threading.Monitor.Exit(objLock)
+                    End Try
                 Else
                     objDialog.SelectedPath = objAnswers.Dequeue()
                     Field(objDialog, "okButton").PerformClick()
