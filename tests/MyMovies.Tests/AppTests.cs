@@ -1,6 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.Collections.Specialized;
 using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
+using MyMovies;
 using MyMovies.Core;
 using MyMovies.Model;
 using MyMovies.ViewModels;
@@ -87,5 +91,53 @@ public class AppTests
         phone.Run(() => list.GetMoviesAsync(MovieInformationEnum.PopularMovies));
         Assert.Equal(20, list.Movies.Count);
         Assert.Equal("Oppenheimer", list.Movies[0].Title);
+        phone.Run(() => list.LoadMore.Execute(null));
+        Assert.Equal(40, list.Movies.Count);
+        Assert.Equal("Django Unchained", list.Movies[20].Title);
+    }
+
+    [Fact]
+    public void ALoadMoreThatFailsKeepsTheListAndTheNextLoadMoreAsksForThatPageAgain()
+    {
+        var list = new MoviesListViewModel();
+        phone.Run(() => list.GetMoviesAsync(MovieInformationEnum.PopularMovies));
+        string api = AppSettings.baseUrl;
+        AppSettings.baseUrl = "http://127.0.0.1:1/3/"; // no server there: the request fails
+        try { phone.Run(() => list.LoadMore.Execute(null)); }
+        finally { AppSettings.baseUrl = api; }
+        Assert.Equal(20, list.Movies.Count);
+        phone.Run(() => list.LoadMore.Execute(null));
+        Assert.Equal("Django Unchained", list.Movies[20].Title);
+    }
+
+    /// <summary>Runs load on the phone and asserts that list changed, each time on the UI thread.</summary>
+    void AssertFillsOnTheUiThread(INotifyCollectionChanged list, Func<Task> load)
+    {
+        var threads = new List<Thread>();
+        list.CollectionChanged += (sender, e) => threads.Add(Thread.CurrentThread);
+        phone.Run(load);
+        Assert.NotEmpty(threads);
+        Assert.All(threads, thread => Assert.Same(Thread.CurrentThread, thread));
+    }
+
+    [Fact]
+    public void AMovieListFillsOnTheUiThread()
+    {
+        var list = new MoviesListViewModel();
+        AssertFillsOnTheUiThread(list.Movies, () => list.GetMoviesAsync(MovieInformationEnum.PopularMovies));
+    }
+
+    [Fact]
+    public void ACastListFillsOnTheUiThread()
+    {
+        var cast = new MovieMembersViewModel(603, true);
+        AssertFillsOnTheUiThread(cast.MovieMembers, cast.LoadMovieMembers);
+    }
+
+    [Fact]
+    public void APersonsMovieListFillsOnTheUiThread()
+    {
+        var movies = new PersonMoviesInformationViewModel(138, true);
+        AssertFillsOnTheUiThread(movies.PersonMovies, movies.LoadPersonMovies);
     }
 }

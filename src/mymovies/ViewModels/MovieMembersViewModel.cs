@@ -81,7 +81,7 @@ namespace MyMovies.ViewModels
         private async Task SaveMovieMembers(List<MovieMember> movieMembers)
         {
             MovieMembers.Clear();
-            await Task.Run(() =>
+            await Device.InvokeOnMainThreadAsync(() =>
             {
                 movieMembers.ForEach(movieMember =>
                 {

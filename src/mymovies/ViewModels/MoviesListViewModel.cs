@@ -59,18 +59,19 @@ namespace MyMovies.ViewModels
 
         /// <summary>
         /// Page 1 clears the list so a new category starts fresh, and higher pages append. The
-        /// category is stored so LoadMore keeps requesting the same list.
+        /// category and page are stored so LoadMore keeps requesting the next page of the same list.
         /// </summary>
         public async Task GetMoviesAsync(MovieInformationEnum typeOfMovieInformation, int page = 1)
         {
             movieInformationEnum = typeOfMovieInformation;
+            this.page = page;
             if(page == 1)
             {
                 Movies.Clear();
             }
             string movies = await GetMoviesJsonAsync(typeOfMovieInformation, page);
             List<MovieInformation> parsedMovies = await parser.getMoviesInformationFromJson(movies);
-            await Task.Run(() =>
+            await Device.InvokeOnMainThreadAsync(() =>
             {
                 parsedMovies.ForEach(movie =>
                 {
@@ -83,13 +84,20 @@ namespace MyMovies.ViewModels
         }
 
         /// <summary>
-        /// This is async void because Command takes an Action. The command cannot await it, and no
-        /// caller sees its exceptions.
+        /// This is async void because Command takes an Action. The command cannot await it, so a
+        /// failed load is caught here and steps the page back, and the next LoadMore asks for it again.
         /// </summary>
         private async void LoadMoreMovies()
         {
             page = page + 1; 
-            await GetMoviesAsync(movieInformationEnum, page);
+            try
+            {
+                await GetMoviesAsync(movieInformationEnum, page);
+            }
+            catch
+            {
+                page = page - 1;
+            }
         }
 
         private async Task<string> GetMoviesJsonAsync(MovieInformationEnum typeOfMovieInformation, int page)

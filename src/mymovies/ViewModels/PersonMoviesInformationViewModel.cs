@@ -83,7 +83,7 @@ namespace MyMovies.ViewModels
         private async Task SavePersonMovies(List<PersonMoviesInformation> personMovies)
         {
             PersonMovies.Clear();
-            await Task.Run(() =>
+            await Device.InvokeOnMainThreadAsync(() =>
             {
                 personMovies.ForEach(personMovie =>
                 {

@@ -10,6 +10,9 @@ namespace MyMovies.Services.ApiConnector
     /// </summary>
     public class ApiConnector: IApiConnector
     {
+        // One client for every request, so its connections are reused rather than piling up.
+        static readonly HttpClient client = new HttpClient();
+
         public async Task<string> GetUpcomingMoviesAsync(int page = 1)
         {
             // page goes into the query unchecked.
@@ -53,9 +56,10 @@ namespace MyMovies.Services.ApiConnector
         /// </summary>
         async Task<string> DoRequest(string url)
         {
-            HttpClient client = new HttpClient();
-            var response = await client.GetAsync(url);
-            return await response.Content.ReadAsStringAsync();
+            using (var response = await client.GetAsync(url))
+            {
+                return await response.Content.ReadAsStringAsync();
+            }
         }
     }
 }
