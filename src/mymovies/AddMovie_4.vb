@@ -189,11 +189,11 @@ Partial Public Class AddMovie
                                         ' drops one character before it. For example,
                                         ' '[ONLINELOCATION="D:\Films"]' at position 1 gives start
                                         ' 18, end 26 and length 8, which is D:\Films without the
-                                        ' quotes.
+                                        ' quotes. Without a "]" after the marker the folder is empty.
                                         If InStr(nvcNotes, "[ONLINELOCATION=") Then
                                             Dim lngStart As Long = InStr(nvcNotes, "[ONLINELOCATION=") + 17
                                             Dim lngEnd As Long = InStr(CInt(lngStart), nvcNotes, "]") - 1
-                                            Dim nvcFolderTemp As String = Mid(nvcNotes, lngStart, lngEnd - lngStart)
+                                            Dim nvcFolderTemp As String = Mid(nvcNotes, lngStart, Math.Max(lngEnd - lngStart, 0))
 
                                             ' The title is marked online only when the folder
                                             ' exists on this machine. Otherwise bitOnline stays 0
@@ -331,6 +331,7 @@ Partial Public Class AddMovie
 
                                         drReader.Close()
 
+                                        If picActor.Image IsNot Nothing Then picActor.Image.Dispose()
                                         picActor.Image = Nothing
 
                                         ' Headshots are looked up by the full built name, with
@@ -380,6 +381,7 @@ Partial Public Class AddMovie
                                             End If
                                             If nvcImage = "" Then
                                                 'Director image not found so import image
+                                                If picActor.Image IsNot Nothing Then picActor.Image.Dispose()
                                                 picActor.Image = Nothing
 
                                                 If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcDirector & ".gif") Then
@@ -490,6 +492,7 @@ Partial Public Class AddMovie
 
                                         imgThumbnailGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
                                         imgThumbnailGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        imgThumbnailGraphics.Dispose()
                                         imgThumbnail.Save(GetInstallPath() & "Covers/" & nvcThumbnailCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgThumbnail.Dispose()
 
@@ -501,7 +504,10 @@ Partial Public Class AddMovie
                                         imgOnlineGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
                                         ' The badge is drawn 56 x 56 in the top-right corner of
                                         ' the thumbnail.
-                                        imgOnlineGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images/Online.png"), bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                        Using imgBadge As Image = Image.FromFile(GetInstallPath() & "Images/Online.png")
+                                            imgOnlineGraphics.DrawImage(imgBadge, bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                        End Using
+                                        imgOnlineGraphics.Dispose()
                                         imgOnline.Save(GetInstallPath() & "Covers/" & nvcOnlineCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgOnline.Dispose()
 
@@ -511,13 +517,17 @@ Partial Public Class AddMovie
 
                                         imgOutGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
                                         imgOutGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
-                                        imgOutGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images/Out.png"), bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                        Using imgBadge As Image = Image.FromFile(GetInstallPath() & "Images/Out.png")
+                                            imgOutGraphics.DrawImage(imgBadge, bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                        End Using
+                                        imgOutGraphics.Dispose()
                                         imgOut.Save(GetInstallPath() & "Covers/" & nvcOutCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgOut.Dispose()
 
                                         ' Only the bare GUID is stored, without prefix or
                                         ' extension. Both cleanups rebuild the file names from it.
                                         nvcCover = nvcCoverGuid
+                                        picCover.Image.Dispose()
                                         picCover.Image = Nothing
                                     End If
 
@@ -609,6 +619,7 @@ Partial Public Class AddMovie
 
                                             If nvcImage = "" Then
                                                 'Actor image not found so import image
+                                                If picActor.Image IsNot Nothing Then picActor.Image.Dispose()
                                                 picActor.Image = Nothing
 
                                                 If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".gif") Then
@@ -648,6 +659,7 @@ Partial Public Class AddMovie
                                                 drReader.Close()
 
                                                 'Now add the actor image
+                                                If picActor.Image IsNot Nothing Then picActor.Image.Dispose()
                                                 picActor.Image = Nothing
 
                                                 If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & nvcActor & ".gif") Then
@@ -696,6 +708,9 @@ Partial Public Class AddMovie
                         Dim intTitle As Integer = drReader.GetInt32(0)
                         Dim nvcCover As String
 
+                        ' The reader holds the command that opened it, so the statements below take a
+                        ' new one.
+                        cmdTarget = conTarget.CreateCommand
                         cmdTarget.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & intTitle
                         nvcCover = cmdTarget.ExecuteScalar
 

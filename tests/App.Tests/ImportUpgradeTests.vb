@@ -50,7 +50,8 @@ Public Class ImportUpgradeTests
             Jpeg(strInstall & "Covers/" & strPrefix & "hand.jpg", 10, 10)
         Next
         Dim strExport As String = strInstall & "export.xml"
-        Dim strOwned As String = Dvd("0001", "Brazil", "Owned", "15", "Ingrid Holm", "Drama", "Peter", "Lang", "Sam", "Anna", "Berg", "Jill")
+        ' Its notes name a location without the closing bracket: the title is imported without a folder.
+        Dim strOwned As String = Dvd("0001", "Brazil", "Owned", "15", "Ingrid Holm", "Drama", "Peter", "Lang", "Sam", "Anna", "Berg", "Jill").Replace("</DVD>", "<Notes>[ONLINELOCATION=""" & strInstall & "</Notes></DVD>")
         Dim strWished As String = Dvd("0003", "Wished", "Wish List", "G", "Ingrid Holm", "Drama", "Tom", "Becker", "Mads")
         File.WriteAllText(strExport, "<Collection>" & strOwned & Dvd("0002", "Night Train", "Owned", "11 år", "Julien Moreau", "Thriller", "Peter", "Lang", "Conductor", "Tom", "Becker", "Guard") & strWished & "</Collection>")
         Const Titles As String = "SELECT nvcLocalTitle, nvcImportId, g.nvcName, nvcDirector, c.nvcName, intCoverWidth, intCoverHeight FROM tblTitles t LEFT JOIN tblGenres g ON g.intID = t.intGenre LEFT JOIN tblCertifications c ON c.intID = t.intCertification ORDER BY 1;"
