@@ -274,17 +274,19 @@ Partial Public Class AddMovie
 
                                 ' The offset 5 passes the four characters of "</b>" plus one more
                                 ' character. The certification cause is the text from there up to
-                                ' the next "<br>".
+                                ' the next "<br>"; without one the cause stays empty.
                                 intPos = InStr(InStr(strHtml, "/mpaa"), strHtml, "</b>") + 5
                                 intEndPos = InStr(intPos, strHtml, "<br>")
-                                strCertificationCause = Mid(strHtml, intPos, intEndPos - intPos)
+                                If intEndPos > 0 Then strCertificationCause = Mid(strHtml, intPos, intEndPos - intPos)
 
                                 If strCertificationCause <> "" Then
                                     ' The offset 6 passes "Rated" and the space after it. The
-                                    ' rating is the next word. For example, "Rated PG-13 for
-                                    ' violence" gives "PG-13".
+                                    ' rating is the next word, or the rest of the cause when no
+                                    ' space follows. For example, "Rated PG-13 for violence" gives
+                                    ' "PG-13".
                                     intPos = InStr(strCertificationCause, "Rated") + 6
                                     intEndPos = InStr(intPos, strCertificationCause, " ")
+                                    If intEndPos = 0 Then intEndPos = Len(strCertificationCause) + 1
                                     strCertification = Mid(strCertificationCause, intPos, intEndPos - intPos)
                                 End If
                             End If
@@ -431,10 +433,13 @@ Partial Public Class AddMovie
 
                         End If
 
-                        While True = True
+                        ' A page without any of these headings, or with no further link, has no
+                        ' cast to read: intPos is then 0 and the scan ends.
+                        While intPos > 0
                             ' The actor name is the text of the next link after intPos, from just
                             ' past its ">" to the next "<".
-                            Dim intStartPos As Integer = InStr(InStr(intPos, strHtml, "<a href=") + 1, strHtml, ">") + 1
+                            Dim intStartPos As Integer = InStr(intPos, strHtml, "<a href=")
+                            If intStartPos > 0 Then intStartPos = InStr(intStartPos + 1, strHtml, ">") + 1
                             If intStartPos > 0 Then
                                 intEndPos = InStr(intStartPos, strHtml, "<")
                             Else
@@ -461,7 +466,8 @@ Partial Public Class AddMovie
                                             ' The offset 17 is the length of <td valign="top">, so
                                             ' the character name starts right after that tag and
                                             ' ends at the next "</td>".
-                                            intStartPos = InStr(intStartPos, strHtml, "<td valign=" & Chr(34) & "top" & Chr(34) & ">") + 17
+                                            intStartPos = InStr(intStartPos, strHtml, "<td valign=" & Chr(34) & "top" & Chr(34) & ">")
+                                            If intStartPos > 0 Then intStartPos = intStartPos + 17
                                         End If
                                         If intStartPos > 0 Then
                                             intEndPos = InStr(intStartPos, strHtml, "</td>")
@@ -648,6 +654,7 @@ Partial Public Class AddMovie
                 End If
             End While
             objReader.Close()
+            objConn2.Close()
 
             objCmd = objConn.CreateCommand()
             objCmd.CommandText = "SELECT intId, nvcName, nvcUrl FROM tblActors ORDER BY nvcName"
@@ -725,6 +732,7 @@ Partial Public Class AddMovie
                 End If
             End While
             objReader.Close()
+            objConn2.Close()
 
             objCmd = objConn.CreateCommand()
             objCmd.CommandText = "UPDATE tblDatabase SET intVersion = 6"
@@ -811,6 +819,7 @@ Partial Public Class AddMovie
                         Dim objThumbGraphics As Graphics = Graphics.FromImage(objThumb)
                         objThumbGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objThumbGraphics.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
+                        objThumbGraphics.Dispose()
                         objThumb.Save(GetInstallPath() & "NewCovers/" & strNewThumb, ImageFormat.Jpeg)
 
                         objThumb.Dispose()
@@ -821,7 +830,10 @@ Partial Public Class AddMovie
                         objGraphics.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
                         ' The 56 x 56 badge is drawn in the top-right corner. Its x position is
                         ' the thumbnail width minus 56.
-                        objGraphics.DrawImage(Image.FromFile(GetInstallPath() & "Images/Online.png"), intNewWidth - 56, 0, 56, 56)
+                        Using objBadge As Image = Image.FromFile(GetInstallPath() & "Images/Online.png")
+                            objGraphics.DrawImage(objBadge, intNewWidth - 56, 0, 56, 56)
+                        End Using
+                        objGraphics.Dispose()
                         objBmp.Save(GetInstallPath() & "NewCovers/" & strNewOnline, ImageFormat.Jpeg)
 
                         objBmp.Dispose()
@@ -830,7 +842,10 @@ Partial Public Class AddMovie
                         Dim objGraphics2 As Graphics = Graphics.FromImage(objBmp2)
                         objGraphics2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objGraphics2.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
-                        objGraphics2.DrawImage(Image.FromFile(GetInstallPath() & "Images/Out.png"), intNewWidth - 56, 0, 56, 56)
+                        Using objBadge As Image = Image.FromFile(GetInstallPath() & "Images/Out.png")
+                            objGraphics2.DrawImage(objBadge, intNewWidth - 56, 0, 56, 56)
+                        End Using
+                        objGraphics2.Dispose()
                         objBmp2.Save(GetInstallPath() & "NewCovers/" & strNewOut, ImageFormat.Jpeg)
 
                         objBmp2.Dispose()
@@ -841,13 +856,16 @@ Partial Public Class AddMovie
                         objUpdateCmd.ExecuteNonQuery()
 
                         objImage.Dispose()
-                    Else
+                    ElseIf Not File.Exists(GetInstallPath() & "NewCovers/" & strCover & ".jpg") Then
+                        ' A bare GUID whose files an interrupted run already wrote to NewCovers
+                        ' is kept; any other cover that is not a file is cleared.
                         Dim objUpdateCmd As OleDb.OleDbCommand = objConn2.CreateCommand
                         objUpdateCmd.CommandText = "UPDATE tblTitles SET nvcCover = '' WHERE intId = " & intId
                         objUpdateCmd.ExecuteNonQuery()
                     End If
                 End If
             End While
+            objConn2.Close()
 
             picCover.Image = Nothing
 

@@ -134,6 +134,37 @@ Public Class ImportUpgradeTests
     End Sub
 
     <Fact>
+    Public Sub UpgradesATitleLookedUpInFrench()
+        Dim strInstall As String = NewInstall()
+        ' Its page has no cast list to read characters from.
+        Sql(strInstall, "UPDATE tblDatabase SET intVersion = 4; INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, nvcCover) VALUES ('Le Port silencieux', 'http://www.allocine.fr/film/fichefilm_gen_cfilm=7001.html', '');")
+        Using objDialogs As New Dialogs
+            RunMain(Sub(frm) Assert.Equal("9|0", Sql(strInstall, "SELECT intVersion, intAmountReached FROM tblDatabase;")))
+            Assert.Equal("Update of cover images finished.", objDialogs.Messages.Last())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResumesAnInterruptedCoverUpdate()
+        Dim strInstall As String = NewInstall()
+        ' The interrupted run had converted the first title (its files are in NewCovers) but not the second.
+        Directory.CreateDirectory(strInstall & "NewCovers")
+        Dim strGuid As String = Guid.NewGuid().ToString()
+        For Each strPrefix As String In {"", "onl", "out", "tmb"}
+            Jpeg(strInstall & "NewCovers/" & strPrefix & strGuid & ".jpg", 100, 133)
+        Next
+        Jpeg(strInstall & "Covers/brazil.jpg", 300, 400)
+        Jpeg(strInstall & "Covers/harbour.jpg", 300, 400)
+        Sql(strInstall, "UPDATE tblDatabase SET intVersion = 6; INSERT INTO tblTitles (nvcLocalTitle, nvcCover) VALUES ('Brazil', '" & strGuid & "'), ('The Silent Harbour', '" & strInstall & "Covers/harbour.jpg');")
+        Using New Dialogs
+            RunMain(Sub(frm) Assert.Equal("9", Sql(strInstall, "SELECT intVersion FROM tblDatabase;")))
+        End Using
+        Assert.Equal(strGuid, Sql(strInstall, "SELECT nvcCover FROM tblTitles WHERE nvcLocalTitle = 'Brazil';"))
+        Assert.Equal(8, Covers(strInstall).Length)
+        Assert.Equal(TitleCovers(strInstall), Covers(strInstall))
+    End Sub
+
+    <Fact>
     Public Sub LeavesACurrentDatabaseAlone()
         Dim strInstall As String = NewInstall()
         Sql(strInstall, "INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, nvcCover) VALUES ('The Silent Harbour', 'http://www.imdb.com/title/tt1000001', 'harbour');")
