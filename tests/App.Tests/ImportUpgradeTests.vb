@@ -50,7 +50,8 @@ Public Class ImportUpgradeTests
             Jpeg(strInstall & "Covers/" & strPrefix & "hand.jpg", 10, 10)
         Next
         Dim strExport As String = strInstall & "export.xml"
-        Dim strOwned As String = Dvd("0001", "Brazil", "Owned", "15", "Ingrid Holm", "Drama", "Peter", "Lang", "Sam", "Anna", "Berg", "Jill")
+        ' Its notes name a location without the closing bracket: the title is imported without a folder.
+        Dim strOwned As String = Dvd("0001", "Brazil", "Owned", "15", "Ingrid Holm", "Drama", "Peter", "Lang", "Sam", "Anna", "Berg", "Jill").Replace("</DVD>", "<Notes>[ONLINELOCATION=""" & strInstall & "</Notes></DVD>")
         Dim strWished As String = Dvd("0003", "Wished", "Wish List", "G", "Ingrid Holm", "Drama", "Tom", "Becker", "Mads")
         File.WriteAllText(strExport, "<Collection>" & strOwned & Dvd("0002", "Night Train", "Owned", "11 år", "Julien Moreau", "Thriller", "Peter", "Lang", "Conductor", "Tom", "Becker", "Guard") & strWished & "</Collection>")
         Const Titles As String = "SELECT nvcLocalTitle, nvcImportId, g.nvcName, nvcDirector, c.nvcName, intCoverWidth, intCoverHeight FROM tblTitles t LEFT JOIN tblGenres g ON g.intID = t.intGenre LEFT JOIN tblCertifications c ON c.intID = t.intCertification ORDER BY 1;"
@@ -130,6 +131,37 @@ Public Class ImportUpgradeTests
         Assert.Equal({"Ingrid Holm, born in Aarhus in 1950, made television documentaries before her first feature.", "Peter Lang trained at the Royal Danish Theatre and has played in forty films.", "Anaïs Lefèvre grew up in Lyon and began on the stage."},
                      Rows(strInstall, "SELECT rtrim(ntxBiography, char(13, 10)) FROM tblDirectors UNION ALL SELECT rtrim(ntxBiography, char(13, 10)) FROM tblActors WHERE nvcUrl <> '';"))
         Assert.Equal("0|0|0|0", Sql(strInstall, "SELECT (SELECT Count(*) FROM tblLoaners), Count(nvcTagLine), Count(intLenter), Count(nvcImportGuid) FROM tblTitles;"))
+    End Sub
+
+    <Fact>
+    Public Sub UpgradesATitleLookedUpInFrench()
+        Dim strInstall As String = NewInstall()
+        ' Its page has no cast list to read characters from.
+        Sql(strInstall, "UPDATE tblDatabase SET intVersion = 4; INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, nvcCover) VALUES ('Le Port silencieux', 'http://www.allocine.fr/film/fichefilm_gen_cfilm=7001.html', '');")
+        Using objDialogs As New Dialogs
+            RunMain(Sub(frm) Assert.Equal("9|0", Sql(strInstall, "SELECT intVersion, intAmountReached FROM tblDatabase;")))
+            Assert.Equal("Update of cover images finished.", objDialogs.Messages.Last())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResumesAnInterruptedCoverUpdate()
+        Dim strInstall As String = NewInstall()
+        ' The interrupted run had converted the first title (its files are in NewCovers) but not the second.
+        Directory.CreateDirectory(strInstall & "NewCovers")
+        Dim strGuid As String = Guid.NewGuid().ToString()
+        For Each strPrefix As String In {"", "onl", "out", "tmb"}
+            Jpeg(strInstall & "NewCovers/" & strPrefix & strGuid & ".jpg", 100, 133)
+        Next
+        Jpeg(strInstall & "Covers/brazil.jpg", 300, 400)
+        Jpeg(strInstall & "Covers/harbour.jpg", 300, 400)
+        Sql(strInstall, "UPDATE tblDatabase SET intVersion = 6; INSERT INTO tblTitles (nvcLocalTitle, nvcCover) VALUES ('Brazil', '" & strGuid & "'), ('The Silent Harbour', '" & strInstall & "Covers/harbour.jpg');")
+        Using New Dialogs
+            RunMain(Sub(frm) Assert.Equal("9", Sql(strInstall, "SELECT intVersion FROM tblDatabase;")))
+        End Using
+        Assert.Equal(strGuid, Sql(strInstall, "SELECT nvcCover FROM tblTitles WHERE nvcLocalTitle = 'Brazil';"))
+        Assert.Equal(8, Covers(strInstall).Length)
+        Assert.Equal(TitleCovers(strInstall), Covers(strInstall))
     End Sub
 
     <Fact>
