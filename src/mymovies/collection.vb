@@ -254,7 +254,7 @@ Public Class collection
         xmlConfig.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' Find existing setting
-        xnodTemp = xmlConfig.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = '" & strName & "']")
+        xnodTemp = xmlConfig.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = """ & strName & """]")
 
         If Not xnodTemp Is Nothing Then
 
@@ -331,7 +331,7 @@ Public Class collection
         xmlConfig.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' Find restriction
-        xnodRestriction = xmlConfig.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = '" & strName & "']")
+        xnodRestriction = xmlConfig.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = """ & strName & """]")
 
         ' Return
         If Not xnodRestriction Is Nothing Then
@@ -534,6 +534,7 @@ Public Class collection
             ' pass whenever intMaxAllowed >= 0.
             If Not dbrTemp.IsDBNull(0) Then strRating = dbrTemp.GetString(0) Else strRating = ""
             dbrTemp.Close()
+            sqlConnection.Close()
 
             ' Only a name equal to "unrated" (any case) goes to the bolBlockUnrated check.
             If LCase(strRating) <> "unrated" Then
@@ -567,6 +568,7 @@ Public Class collection
             ' When the title or its certification row does not exist, nothing is returned
             ' explicitly, so the Boolean result is False.
             dbrTemp.Close()
+            sqlConnection.Close()
         End If
 
     End Function
@@ -734,7 +736,9 @@ Public Class collection
         createScmFromDb = sqlConnection.CreateCommand
         createScmFromDb.Connection = sqlConnection
         createScmFromDb.CommandText = "SELECT nvcFolder FROM tblTitles WHERE intId = " & intTitle
-        strFolder = createScmFromDb.ExecuteScalar
+        Dim objFolder As Object = createScmFromDb.ExecuteScalar
+        ' A NULL folder field reads as an empty one.
+        If IsDBNull(objFolder) Then strFolder = "" Else strFolder = objFolder
         sqlConnection.Close()
         ' ExecuteScalar returns Nothing when no title has this id.
         If Not strFolder Is Nothing Then
@@ -824,7 +828,7 @@ Public Class collection
                                 Dim strExtension As String = LCase(Mid(strFile, InStrRev(strFile, ".") + 1, Len(strFile) - InStrRev(strFile, ".")))
                                 If strExtension = "avi" Or strExtension = "asx" Or strExtension = "mpg" Or strExtension = "mpeg" Or strExtension = "dvr-ms" Or strExtension = "wmv" Or strExtension = "mp4" Or strExtension = "vob" Or strExtension = "ts" Or strExtension = "avs" Then
                                     intFiles = intFiles + 1
-                                    strFiles = strFiles & String.Format(strTemplatesMedia, strFile)
+                                    strFiles = strFiles & String.Format(strTemplatesMedia, Security.SecurityElement.Escape(strFile))
                                 End If
                             Next
                             ' A playlist is written only for two or more matching files. A single
@@ -1066,14 +1070,15 @@ Public Class collection
     End Function
 
     ''' <summary>
-    ''' Sends Win down, M down, Win up through keybd_event. The shell handles this as Win+M and
-    ''' minimizes open windows.
+    ''' Sends Win down, M down, M up, Win up through keybd_event. The shell handles this as Win+M
+    ''' and minimizes open windows.
     ''' </summary>
     Private Sub Minimize()
 
         'Win-M
         keybd_event(VK_LWIN, 0, Nothing, Nothing)
         keybd_event(&H4D, 0, 0, Nothing)
+        keybd_event(&H4D, 0, KEYEVENTF_KEYUP, Nothing)
         keybd_event(VK_LWIN, 0, KEYEVENTF_KEYUP, Nothing)
 
     End Sub
@@ -1159,8 +1164,8 @@ Public Class collection
         Try
             System.Diagnostics.Process.Start(psiDaemon)
         Catch ex As System.Exception
-            ' Raised on the worker thread, so no caller in this class receives it.
-            Throw New Exception("Could not start Daemon Tools", ex)
+            ' Raised on the worker thread, where no caller receives it and, thrown on, it would end
+            ' the host process, so the failure stops here.
         End Try
 
     End Sub
@@ -1191,7 +1196,8 @@ Public Class collection
             System.Diagnostics.Process.Start("C:\WINDOWS\eHome\ehshell.exe")
 
         Catch ex As Exception
-            Throw New Exception("Could not start TheaterTek", ex)
+            ' As in MountDaemonThread: thrown on from this worker thread it would end the host
+            ' process, so the failure stops here.
         End Try
 
     End Sub
@@ -1477,7 +1483,7 @@ Public Class collection
                     strItems = strItems & strNavLeft & "|"
                     ' Spaces become &nbsp; and hyphens become &#8209; (non-breaking hyphen), so a
                     ' name never wraps across lines.
-                    strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(strItemTitle, " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intRows + intColumns & """></span></td></tr>"
+                    strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(Net.WebUtility.HtmlEncode(strItemTitle), " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intRows + intColumns & """></span></td></tr>"
                 Next
                 ' Close Database pointer
                 dbrTemp.Close()
@@ -1515,7 +1521,7 @@ Public Class collection
                     If Not dbrTemp.IsDBNull(1) Then strItemTitle = dbrTemp.GetValue(1) Else strItemTitle = ""
                     strNavLeft = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
                     strItems = strItems & strNavLeft & "|"
-                    strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(strItemTitle, " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intColumn + intColumns & """></span></td></tr>"
+                    strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(Net.WebUtility.HtmlEncode(strItemTitle), " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intColumn + intColumns & """></span></td></tr>"
                 Next
 
                 ' Close Database pointer
@@ -1554,7 +1560,7 @@ Public Class collection
                     If Not dbrTemp.IsDBNull(1) Then strItemTitle = dbrTemp.GetValue(1) Else strItemTitle = ""
                     strNavLeft = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
                     strItems = strItems & strNavLeft & "|"
-                    strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(strItemTitle, " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intColumn + intColumns & """></span></td></tr>"
+                    strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(Net.WebUtility.HtmlEncode(strItemTitle), " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intColumn + intColumns & """></span></td></tr>"
                 Next
 
                 ' Close Database pointer
@@ -1740,7 +1746,7 @@ Public Class collection
                 strItems = strItems & strNavLeft & "|"
 
                 ' Add item to item table in html
-                strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & strItemTitle & "<span class=""btnright_dormant"" id=""item" & intRow + intOrdinaryItems & """></span></td></tr>"
+                strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Net.WebUtility.HtmlEncode(strItemTitle) & "<span class=""btnright_dormant"" id=""item" & intRow + intOrdinaryItems & """></span></td></tr>"
 
             Next
 
@@ -2020,7 +2026,7 @@ Public Class collection
                         End If
 
                         ' Add item to item table in html
-                        strFocusTableHtml = strFocusTableHtml & "<td width=""" & intColumnWidth & """ height=""194"" class=""btnMediaTD"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnMedia_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnMedia_focus')"" onclick=""DoNavigation()""><span id=""item" & intColumnCount + intOrdinaryItems & """ class=""btnMedia_dormant"">" & strItemCoverArt & "</span><div class=""btnMediaText"" id=""mediaText" & intColumnCount & """ textValue=""" & strItemTitle & """></div></td>"
+                        strFocusTableHtml = strFocusTableHtml & "<td width=""" & intColumnWidth & """ height=""194"" class=""btnMediaTD"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnMedia_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnMedia_focus')"" onclick=""DoNavigation()""><span id=""item" & intColumnCount + intOrdinaryItems & """ class=""btnMedia_dormant"">" & strItemCoverArt & "</span><div class=""btnMediaText"" id=""mediaText" & intColumnCount & """ textValue=""" & Net.WebUtility.HtmlEncode(strItemTitle) & """></div></td>"
 
                     End If
 

@@ -26,6 +26,14 @@ Public Class CollectionTests
         Return String.Join(",", Regex.Matches(strItems, "open\w+\((?:\\'\w+\\',)?(\d+)").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
     End Function
 
+    ' How many file handles this process holds open on the install's database.
+    Private Function DatabaseHandles() As Integer
+        Dim objStart As New Diagnostics.ProcessStartInfo("find", "/proc/" & Diagnostics.Process.GetCurrentProcess().Id & "/fd -lname " & strInstall & "mymovies.mdb") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using objProcess As Diagnostics.Process = Diagnostics.Process.Start(objStart)
+            Return objProcess.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+        End Using
+    End Function
+
     <Theory>
     <InlineData("Titles", "tblTitles.nvcLocalTitle", "", "", "False", "2,1,3")>
     <InlineData("Titles", "tblTitles.nvcLocalTitle", "", "", "True", "2")>
@@ -47,6 +55,15 @@ Public Class CollectionTests
         Assert.Equal(strIds.Split(","c).Length, CInt(objCollection.GetCollectionItems(strView, strFilter, strValue, strOnlineOnly)))
         Assert.Equal(strIds.Split(","c).Length, Regex.Matches(objCollection.GetFocusTableHTML(), "DoNavigation").Count)
         If strView = "Years" Then Assert.Contains("textValue=""1995""", objCollection.GetFocusTableHTML())
+    End Sub
+
+    <Fact>
+    Public Sub EncodesATitleWithQuotesInTheTableHtml()
+        Sql(strInstall, "INSERT INTO tblTitles (nvcLocalTitle, intCertification) VALUES ('""Crocodile"" Dundee', 2);")
+        objCollection.GetFocusTable("Titles", "tblTitles.nvcLocalTitle", "", "", "", "4", "2")
+        Assert.Contains("textValue=""&quot;Crocodile&quot; Dundee""", objCollection.GetFocusTableHTML())
+        objCollection.GetFocusSearchTable("Titles", "Dundee")
+        Assert.Contains(">&quot;Crocodile&quot;&nbsp;Dundee<", objCollection.GetFocusSearchTableHTML())
     End Sub
 
     <Fact>
@@ -100,6 +117,7 @@ Public Class CollectionTests
         objCollection.SetRestriction("*", "PG")
         Assert.Equal({"PG", "2", "PG"}, {objCollection.GetRestriction("*"), objCollection.GetMaxRestriction(), objCollection.GetMaxRestrictionString()})
         Assert.Equal({True, False, False}, {objCollection.ParentalTitleAllowed("2", "False", "3"), objCollection.ParentalTitleAllowed("1", "False", "5"), objCollection.ParentalTitleAllowed("2", "False", "2")})
+        Assert.Equal(0, DatabaseHandles())
         Assert.Equal("2", Ids(objCollection.GetFocusTable("Titles", "tblTitles.intId", "", "", "", 4, 2)))
         Assert.Equal("3,2,1", Ids(objCollection.GetFocusTable("Titles", "tblTitles.intId DESC", "", "LastAdded", "", 4, 2, False, False, False)))
         Assert.Equal(0, objCollection.GetSearchCollectionItems("Titles", "Brazil"))
@@ -118,16 +136,19 @@ Public Class CollectionTests
     <Fact>
     Public Sub FindsAVideoMountsAnImageAndStartsThePlayer()
         Dim strMovies As String = strInstall & "Movies/"
-        For Each strFile As String In {"Dvd/VIDEO_TS/VTS_01_1.VOB", "Parts/Film CD1.avi", "Parts/Film CD2.avi", "Parts/Film CD3.mpg", "Parts/notes.txt", "Image/film.iso", "Image/film.avi", "One/film.wmv", "Empty/notes.txt"}
+        For Each strFile As String In {"Dvd/VIDEO_TS/VTS_01_1.VOB", "Parts/Film CD1.avi", "Parts/Film CD2.avi", "Parts/Film CD3.mpg", "Parts/notes.txt", "Image/film.iso", "Image/film.avi", "One/film.wmv", "Empty/notes.txt", "Pair/Romeo & Juliet 1.avi", "Pair/Romeo & Juliet 2.avi"}
             Directory.CreateDirectory(Path.GetDirectoryName(strMovies & strFile))
             File.WriteAllText(strMovies & strFile, "")
         Next
-        Sql(strInstall, "INSERT INTO tblTitles (intId, nvcFolder) VALUES (10, '" & strMovies & "Dvd'), (11, '" & strMovies & "Parts'), (12, '" & strMovies & "Image'), (13, '" & strMovies & "One'), (14, '" & strMovies & "Gone'), (15, ''), (16, '" & strMovies & "Empty');")
+        Sql(strInstall, "INSERT INTO tblTitles (intId, nvcFolder) VALUES (10, '" & strMovies & "Dvd'), (11, '" & strMovies & "Parts'), (12, '" & strMovies & "Image'), (13, '" & strMovies & "One'), (14, '" & strMovies & "Gone'), (15, ''), (16, '" & strMovies & "Empty'), (17, NULL), (18, '" & strMovies & "Pair');")
         Assert.Equal(strMovies & "Dvd\VIDEO_TS", objCollection.GetFirstCompatibleVideo("10", "False", "False"))
         Assert.Equal(strMovies & "Parts\mymovies.wpl", objCollection.GetFirstCompatibleVideo("11", "False", "False"))
         Assert.Matches("^<\?wpl .*<seq><media src=""" & strMovies & "Parts/Film CD1\.avi""/><media src=""" & strMovies & "Parts/Film CD2\.avi""/><media src=""" & strMovies & "Parts/Film CD3\.mpg""/></seq>", File.ReadAllText(strMovies & "Parts/mymovies.wpl"))
-        Assert.Equal({strMovies & "Image/film.iso", strMovies & "Image/film.avi", strMovies & "One/film.wmv", "-2|The folder " & strMovies & "Gone was not found.", "-4", "", "-5"},
-                     {objCollection.GetFirstCompatibleVideo("12", "False", "False"), objCollection.GetFirstCompatibleVideo("12", "True", "False"), objCollection.GetFirstCompatibleVideo("13", "False", "False"), objCollection.GetFirstCompatibleVideo("14", "False", "False"), objCollection.GetFirstCompatibleVideo("15", "False", "False"), objCollection.GetFirstCompatibleVideo("16", "False", "False"), objCollection.GetFirstCompatibleVideo("99", "False", "False")})
+        Dim xmlPlaylist As New Xml.XmlDocument
+        xmlPlaylist.Load(objCollection.GetFirstCompatibleVideo("18", "False", "False"))
+        Assert.Equal(strMovies & "Pair/Romeo & Juliet 1.avi", xmlPlaylist.SelectSingleNode("//media/@src").Value)
+        Assert.Equal({strMovies & "Image/film.iso", strMovies & "Image/film.avi", strMovies & "One/film.wmv", "-2|The folder " & strMovies & "Gone was not found.", "-4", "-4", "", "-5"},
+                     {objCollection.GetFirstCompatibleVideo("12", "False", "False"), objCollection.GetFirstCompatibleVideo("12", "True", "False"), objCollection.GetFirstCompatibleVideo("13", "False", "False"), objCollection.GetFirstCompatibleVideo("14", "False", "False"), objCollection.GetFirstCompatibleVideo("15", "False", "False"), objCollection.GetFirstCompatibleVideo("17", "False", "False"), objCollection.GetFirstCompatibleVideo("16", "False", "False"), objCollection.GetFirstCompatibleVideo("99", "False", "False")})
 
         ' The mount program and the player are the stand-in scripts, copied where they log.
         Dim strStubs As String = Path.GetDirectoryName(GetType(CollectionTests).Assembly.Location) & "/../../../../../stubs/Programs/"
@@ -142,6 +163,11 @@ Public Class CollectionTests
             intWait += 1
         End While
         Assert.Equal("-mount 0," & strMovies & "Image/film.iso" & vbLf, File.ReadAllText(strInstall & "mount.sh.log"))
+        ' A mount program that fails to start (here a file that is no program) leaves the host running:
+        ' the start fails on the mount thread within the second waited.
+        objCollection.SetConfiguration("D-Tools", strInstall & "mymovies.exe.config")
+        Assert.Equal("", objCollection.MountISOFile(strMovies & "Image/film.iso"))
+        Threading.Thread.Sleep(1000)
 
         Registry.ClassesRoot.DeleteSubKeyTree("TheaterTek.playback", False)
         Assert.Equal("TheaterTek was not found. Please check that it is installed.", objCollection.StartTheaterTek(strMovies & "One/film.wmv"))
