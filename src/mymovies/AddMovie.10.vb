@@ -49,8 +49,8 @@ Partial Public Class AddMovie
         End If
 
     'DVD release date
-        If txtDVDRelease.Text <> "" Then
-            strDVDRelease = "#" & CDate(txtDVDRelease.Text) & "#"
+        If IsDate(txtDVDRelease.Text) Then
+            strDVDRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture) & "#"
         Else
             strDVDRelease = "NULL"
         End If
@@ -132,7 +132,7 @@ Partial Public Class AddMovie
                                 strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
-                        Else
+                        ElseIf InStr(strSource, "<a name=""headshot") > 0 Then
                             Dim intPosPhotoStart, intPosPhotoEnd As Integer
                             Dim strPhotoUrl As String
                             intPosPhotoStart = InStr(InStr(strSource, "<a name=""headshot"), strSource, "src=") + 5

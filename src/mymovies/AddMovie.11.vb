@@ -194,19 +194,17 @@ Partial Public Class AddMovie
             cnDatabase = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
             cnDatabase.Open()
             cmdDatabase = cnDatabase.CreateCommand()
-            ' Genres and certifications are joined in the WHERE clause, so a title whose intGenre
-            ' or intCertification has no matching row returns no record and the fields keep their
-            ' previous values.
+            ' Genres and certifications are left-joined, so a title whose intGenre or
+            ' intCertification has no matching row still returns its record, with a NULL name.
             cmdDatabase.CommandText = "SELECT tblTitles.nvcLocalTitle, tblTitles.nvcOriginalTitle, tblTitles.ntxDescription, " & _
                                         "tblTitles.nvcDirector, tblTitles.intProductionYear, tblTitles.datDVDRelease, " & _
                                         "tblTitles.intRating, tblTitles.intRuntime, tblTitles.nvcCover, tblTitles.intCoverWidth, " & _
                                         "tblTitles.intCoverHeight, tblTitles.bitOnline, tblGenres.nvcName, tblTitles.intOfflineNumber, " & _
                                         "tblTitles.nvcFolder, tblTitles.nvcTagLine, tblTitles.nvcUrl, tblTitles.bitWatched, " & _
                                         "tblTitles.nvcTrailerUrl, tblCertifications.nvcName, tblTitles.nvcCertificationCause " & _
-                                        "FROM tblTitles, tblGenres, tblCertifications " & _
-                                        "WHERE tblCertifications.intId = tblTitles.intCertification " & _
-                                        "AND tblGenres.intId = tblTitles.intGenre " & _
-                                        "AND tblTitles.intId = " & ids & ";"
+                                        "FROM (tblTitles LEFT JOIN tblGenres ON tblGenres.intId = tblTitles.intGenre) " & _
+                                        "LEFT JOIN tblCertifications ON tblCertifications.intId = tblTitles.intCertification " & _
+                                        "WHERE tblTitles.intId = " & ids & ";"
             drDatabase = cmdDatabase.ExecuteReader()
             If drDatabase.Read Then
                 If Not drDatabase.IsDBNull(0) Then
@@ -382,7 +380,7 @@ Partial Public Class AddMovie
             ' The cover name is read before the title row is deleted, because the row is the only
             ' place that name is stored.
             cmdDatabase.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & aryEditMovieIds.Item(cmbMovies.SelectedIndex)
-            Dim result As String = cmdDatabase.ExecuteScalar
+            Dim result As String = Convert.ToString(cmdDatabase.ExecuteScalar)
             If Not result Is Nothing AndAlso result <> "" Then
                 ' The displayed image is disposed to release the file that Image.FromFile holds
                 ' open, so the cover can be deleted.

@@ -95,13 +95,13 @@ Partial Public Class AddMovie
 		End If
 		
 		'Right, now that we got that little detail over with, lets concentrate on
-		'the date. If the DVD release is left empty in the add screen, we store
-		'NULL instead of a date
-		If txtDVDRelease.Text <> "" Then
+		'the date. If the DVD release is left empty in the add screen, or is no date,
+		'we store NULL instead of a date
+		If IsDate(txtDVDRelease.Text) Then
 			' Jet date literals are wrapped in #, and yyyy-MM-dd keeps the literal independent of
 			' the locale. For example, 15 March 2004 becomes #2004-03-15#. CDate reads the text in
-			' the current culture and throws on text it cannot parse.
-			strVideoDVDRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd") & "#"
+			' the current culture.
+			strVideoDVDRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture) & "#"
 		Else
 			' Unquoted, so the column receives a real NULL rather than a string.
 			strVideoDVDRelease = "NULL"

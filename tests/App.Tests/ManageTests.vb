@@ -113,6 +113,7 @@ Public Class ManageTests
                             frm.btnAddTitle.PerformClick()
                         End Using
                         FillTitle(frm, "Aliens", strCover)
+                        frm.txtDVDRelease.Text = "18/07/1986"
                         frm.rbtOffline.Checked = True
                         Using New Answers("", "two", "2")
                             For i As Integer = 1 To 3
@@ -124,9 +125,9 @@ Public Class ManageTests
                     End Using
                 End Sub)
         Assert.Equal({"The disc number must be a number.", "Please enter a local title."}, objMessages)
-        Dim strRow As String = Sql(strInstall, "SELECT nvcFolder, nvcCover, intCoverWidth, bitOnline, intOfflineNumber FROM tblTitles WHERE nvcLocalTitle = 'Aliens';")
+        Dim strRow As String = Sql(strInstall, "SELECT nvcFolder, nvcCover, intCoverWidth, bitOnline, intOfflineNumber, datDVDRelease FROM tblTitles WHERE nvcLocalTitle = 'Aliens';")
         Dim strId As String = strRow.Split("|"c)(1)
-        Assert.Equal("|" & strId & "|300|0|2", strRow)
+        Assert.Equal("|" & strId & "|300|0|2|", strRow)
         Assert.Contains("tmb" & strId & ".jpg", Covers(strInstall))
         Assert.Equal(8, Covers(strInstall).Length)
     End Sub
@@ -144,6 +145,7 @@ Public Class ManageTests
     <Fact>
     Public Sub EditsUpdatesAndCancelsATitle()
         Dim strInstall As String = SeedTitles()
+        Sql(strInstall, "UPDATE tblTitles SET intGenre = 0, intCertification = NULL WHERE intId = 2;")
         Dim strFolder As String = Path.GetDirectoryName(NewCover("Alien"))
         RunMain(Sub(frm)
                     frm.cmbMovies.SelectedIndex = 0
@@ -158,6 +160,7 @@ Public Class ManageTests
                     Assert.Equal("", frm.txtLocalTitle.Text)
                     frm.cmbMovies.SelectedIndex = 0
                     frm.cmbMovies.SelectedIndex = 1
+                    Assert.Equal({"Aliens", "", "Unrated"}, {frm.txtLocalTitle.Text, frm.txtGenre.Text, frm.cmbMPAARating.Text})
                     frm.rbtOffline.Checked = True
                     Using New Answers("4")
                         frm.btnAddTitle.PerformClick()
@@ -171,6 +174,28 @@ Public Class ManageTests
         Assert.StartsWith("Alien (Director's Cut)|9|" & strFolder & "|5|", strRow)
         Assert.Contains("tmb" & strRow.Split("|"c)(4) & ".jpg", Covers(strInstall))
         Assert.Equal("|0|4|", Sql(strInstall, "SELECT nvcFolder, bitOnline, intOfflineNumber, nvcCover FROM tblTitles WHERE intId = 2;"))
+    End Sub
+
+    ' The director's page of a French lookup has no headshot anchor, which the English layout looks for.
+    <Fact>
+    Public Sub UpdatesATitleWhoseNewDirectorPageHasNoHeadshot()
+        Dim strInstall As String = SeedTitles()
+        Dim strFolder As String = Path.GetDirectoryName(NewCover("Alien"))
+        RunMain(Sub(frm)
+                    Using New Dialogs
+                        frm.cmbLanguage.SelectedItem = "Français"
+                        frm.txtSearch.Text = "port"
+                        frm.btnSearch.PerformClick()
+                        frm.lstResults.SelectedIndex = 0
+                        frm.cmbLanguage.SelectedItem = "English"
+                        frm.cmbMovies.SelectedIndex = 0
+                        Using New Answers(strFolder)
+                            frm.btnAddTitle.PerformClick()
+                        End Using
+                    End Using
+                End Sub)
+        Assert.Equal("Ridley Scott|", Sql(strInstall, "SELECT nvcName, nvcImage FROM tblDirectors;"))
+        Assert.Equal("Alien|" & strFolder, Sql(strInstall, "SELECT nvcLocalTitle, nvcFolder FROM tblTitles WHERE intId = 1;"))
     End Sub
 
     <Fact>
@@ -191,5 +216,19 @@ Public Class ManageTests
         Assert.Equal("2|1" & vbLf & "2|3", Sql(strInstall, "SELECT intTitle, intActor FROM tblTitleActor ORDER BY intActor;"))
         Assert.Equal("Michael Biehn" & vbLf & "Sigourney Weaver", Sql(strInstall, "SELECT nvcName FROM tblActors ORDER BY nvcName;"))
         Assert.Empty(Covers(strInstall))
+    End Sub
+
+    <Fact>
+    Public Sub DeletesATitleWithoutACoverName()
+        Dim strInstall As String = SeedTitles()
+        Sql(strInstall, "UPDATE tblTitles SET nvcCover = NULL WHERE intId = 2;")
+        RunMain(Sub(frm)
+                    Using New Dialogs
+                        frm.cmbMovies.SelectedIndex = 1
+                        frm.btnDeleteTitle.PerformClick()
+                    End Using
+                    Assert.Equal({"Alien"}, frm.cmbMovies.Items.Cast(Of String)())
+                End Sub)
+        Assert.Equal("Alien", Sql(strInstall, "SELECT nvcLocalTitle FROM tblTitles;"))
     End Sub
 End Class
