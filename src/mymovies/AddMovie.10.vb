@@ -116,7 +116,7 @@ Partial Public Class AddMovie
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             ElseIf Mid(strPhotoUrl, Len(strPhotoUrl) - 2, 3) = "gif" Then
                                 lblStatus.Text = LocalizationString(10074)
@@ -129,7 +129,7 @@ Partial Public Class AddMovie
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
                         ElseIf InStr(strSource, "<a name=""headshot") > 0 Then
@@ -150,7 +150,7 @@ Partial Public Class AddMovie
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
                         End If

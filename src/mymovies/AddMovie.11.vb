@@ -238,6 +238,8 @@ Partial Public Class AddMovie
                 txtRating.Text = drDatabase.GetInt32(6)
                 txtRuntime.Text = drDatabase.GetInt32(7)
                 OpenCoverFile.FileName = ""
+                ' The previous title's image is disposed to release the file it holds open.
+                If Not picCover.Image Is Nothing Then picCover.Image.Dispose()
                 If Not drDatabase.IsDBNull(8) Then
                     If drDatabase.GetString(8) <> "" Then
                         ' nvcCover holds only the base name of the cover. A value of "123" loads
@@ -353,6 +355,7 @@ Partial Public Class AddMovie
         aryActorBiographys.Clear()
         lstActors.Items.Clear()
         If bolClearCover Then
+            If Not picCover.Image Is Nothing Then picCover.Image.Dispose()
             picCover.Image = Nothing
             OpenCoverFile.FileName = ""
         End If

@@ -11,6 +11,7 @@ Partial Public Class AddMovie
             Dim strCoverFile As String = OpenCoverFile.FileName
 
             ' Image.FromFile keeps the source file open for as long as picCover holds the image.
+            If Not picCover.Image Is Nothing Then picCover.Image.Dispose()
             picCover.Image = Drawing.Image.FromFile(strCoverFile)
 
             ' A folder name is suggested only when the search box is empty, so text the user typed
@@ -110,6 +111,7 @@ Partial Public Class AddMovie
                             objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                             objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                            objGraphicThumbnail.Dispose()
                             objBitmapThumbnail.Dispose()
 
                             ' generar también la caratula con la marca de online
@@ -122,6 +124,7 @@ Partial Public Class AddMovie
                             ' gives a negative x, and the mark is clipped at the left edge.
                             objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
                             objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                            objGraphicOnline.Dispose()
                             objBitmapOnline.Dispose()
 
                             ' generar también la caratula con la marca de offline
@@ -131,6 +134,7 @@ Partial Public Class AddMovie
                             objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                             objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
                             objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                            objGraphicOut.Dispose()
                             objBitmapOut.Dispose()
 
                             ' From here on, reads of OpenCoverFile.FileName get the copy in Covers
@@ -188,6 +192,7 @@ Partial Public Class AddMovie
                                     objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                                     objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                                     objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                                    objGraphicThumbnail.Dispose()
                                     objBitmapThumbnail.Dispose()
 
                                     ' generar también la caratula con la marca de online
@@ -197,6 +202,7 @@ Partial Public Class AddMovie
                                     objGraphicOnline.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                                     objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
                                     objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                                    objGraphicOnline.Dispose()
                                     objBitmapOnline.Dispose()
 
                                     ' generar también la caratula con la marca de offline
@@ -206,6 +212,7 @@ Partial Public Class AddMovie
                                     objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                                     objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
                                     objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                                    objGraphicOut.Dispose()
                                     objBitmapOut.Dispose()
 
                                     OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strFinalCover
@@ -259,6 +266,7 @@ Partial Public Class AddMovie
                         objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                         objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                        objGraphicThumbnail.Dispose()
                         objBitmapThumbnail.Dispose()
 
                         ' generar también la caratula con la marca de online
@@ -268,6 +276,7 @@ Partial Public Class AddMovie
                         objGraphicOnline.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                         objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
                         objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                        objGraphicOnline.Dispose()
                         objBitmapOnline.Dispose()
 
                         ' generar también la caratula con la marca de offline
@@ -277,6 +286,7 @@ Partial Public Class AddMovie
                         objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                         objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
                         objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                        objGraphicOut.Dispose()
                         objBitmapOut.Dispose()
 
                         OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strFinalCover
@@ -330,6 +340,7 @@ Partial Public Class AddMovie
                             objGraphicThumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             objGraphicThumbnail.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                             objBitmapThumbnail.Save(GetInstallPath() & "Covers/" & strFinalThumbnail, Imaging.ImageFormat.Jpeg)
+                            objGraphicThumbnail.Dispose()
                             objBitmapThumbnail.Dispose()
 
                             ' generar también la caratula con la marca de online
@@ -339,6 +350,7 @@ Partial Public Class AddMovie
                             objGraphicOnline.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                             objGraphicOnline.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intImageWidth - 56, 0, 56, 56)
                             objBitmapOnline.Save(GetInstallPath() & "Covers/" & strFinalOnline, Imaging.ImageFormat.Jpeg)
+                            objGraphicOnline.Dispose()
                             objBitmapOnline.Dispose()
 
                             ' generar también la caratula con la marca de offline
@@ -348,6 +360,7 @@ Partial Public Class AddMovie
                             objGraphicOut.DrawImage(picCover.Image, 0, 0, intImageWidth, intImageHeight)
                             objGraphicOut.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intImageWidth - 56, 0, 56, 56)
                             objBitmapOut.Save(GetInstallPath() & "Covers/" & strFinalOut, Imaging.ImageFormat.Jpeg)
+                            objGraphicOut.Dispose()
                             objBitmapOut.Dispose()
 
                             OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strFinalCover

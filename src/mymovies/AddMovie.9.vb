@@ -197,7 +197,7 @@ Partial Public Class AddMovie
 									picActor.Image.Save(strInstallPath & "Photos/" & "Director" & CStr(intDirector) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 									intImageWidth = picActor.Image.Width
 									intImageHeight = picActor.Image.Height
-									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".jpg', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
+									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\" & "Director" & CStr(intDirector) & ".jpg', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
 									dbTitle.Execute(strSQLImage)
 								ElseIf Mid(strPreImage, Len(strPreImage) - 2, 3) = "gif" Then ' If extension is gif
 									lblStatus.Text = "Getting director image..."
@@ -206,7 +206,7 @@ Partial Public Class AddMovie
 									picActor.Image.Save(strInstallPath & "Photos/" & "Director" & CStr(intDirector) & ".gif", System.Drawing.Imaging.ImageFormat.Gif)
 									intImageWidth = picActor.Image.Width
 									intImageHeight = picActor.Image.Height
-									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".gif', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
+									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\" & "Director" & CStr(intDirector) & ".gif', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
 									dbTitle.Execute(strSQLImage)
 								End If
 							End If
@@ -234,7 +234,7 @@ Partial Public Class AddMovie
 									picActor.Image.Save(strInstallPath & "Photos/" & "Director" & CStr(intDirector) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 									intImageWidth = picActor.Image.Width
 									intImageHeight = picActor.Image.Height
-									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & strInstallPath & "Photos\" & "Director" & CStr(intDirector) & ".jpg', nvcImageUrl = '" & SecureSQL(strImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
+									strSQLImage = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\" & "Director" & CStr(intDirector) & ".jpg', nvcImageUrl = '" & SecureSQL(strImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intDirector)
 									dbTitle.Execute(strSQLImage)
 								End If
 							End If
@@ -406,7 +406,7 @@ Partial Public Class AddMovie
 											picActor.Image.Save(strInstallPath & "Photos/" & "Actor" & CStr(intActor) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 											intImageWidth = picActor.Image.Width
 											intImageHeight = picActor.Image.Height
-											strSQLImage = "UPDATE tblActors SET nvcImage = '" & strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".jpg', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
+											strSQLImage = "UPDATE tblActors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\" & "Actor" & CStr(intActor) & ".jpg', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
 											dbTitle.Execute(strSQLImage)
 										ElseIf Mid(strPreImage, Len(strPreImage) - 2, 3) = "gif" Then ' If extension is gif
 											lblStatus.Text = Replace(Replace(LocalizationString(10070), "%1", CStr(i + 1)), "%2", CStr(lstActors.Items.Count)) 'Getting actor image (" & i+1 & " of " & lstActors.Items.Count & ")...
@@ -415,7 +415,7 @@ Partial Public Class AddMovie
 											picActor.Image.Save(strInstallPath & "Photos/" & "Actor" & CStr(intActor) & ".gif", System.Drawing.Imaging.ImageFormat.Gif)
 											intImageWidth = picActor.Image.Width
 											intImageHeight = picActor.Image.Height
-											strSQLImage = "UPDATE tblActors SET nvcImage = '" & strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".gif', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
+											strSQLImage = "UPDATE tblActors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\" & "Actor" & CStr(intActor) & ".gif', nvcImageUrl = '" & SecureSQL(strPreImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
 											dbTitle.Execute(strSQLImage)
 										End If
 									End If
@@ -436,7 +436,7 @@ Partial Public Class AddMovie
 											picActor.Image.Save(strInstallPath & "Photos/" & "Actor" & CStr(intActor) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 											intImageWidth = picActor.Image.Width
 											intImageHeight = picActor.Image.Height
-											strSQLImage = "UPDATE tblActors SET nvcImage = '" & strInstallPath & "Photos\" & "Actor" & CStr(intActor) & ".jpg', nvcImageUrl = '" & SecureSQL(strImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
+											strSQLImage = "UPDATE tblActors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\" & "Actor" & CStr(intActor) & ".jpg', nvcImageUrl = '" & SecureSQL(strImage) & "', intImageWidth = " & CStr(intImageWidth) & ", intImageHeight = " & CStr(intImageHeight) & " WHERE intID = " & CStr(intActor)
 											dbTitle.Execute(strSQLImage)
 										End If
 									End If
@@ -456,6 +456,8 @@ Partial Public Class AddMovie
 				End If
 			Next 
 		End If
+		recTitles.Close()
+		dbTitle.Close()
 		
 		SetAmountReached()
 
@@ -484,6 +486,7 @@ Partial Public Class AddMovie
 		aryActorCharacters.Clear()
 		aryActorBiographys.Clear()
 		lstActors.Items.Clear()
+		If Not picCover.Image Is Nothing Then picCover.Image.Dispose()
 		picCover.Image = Nothing
 		' With FileName empty, the next movie stores no cover or cover size unless a new cover is
 		' chosen.
