@@ -49,8 +49,8 @@ Partial Public Class AddMovie
         End If
 
     'DVD release date
-        If txtDVDRelease.Text <> "" Then
-            strDVDRelease = "#" & CDate(txtDVDRelease.Text) & "#"
+        If IsDate(txtDVDRelease.Text) Then
+            strDVDRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture) & "#"
         Else
             strDVDRelease = "NULL"
         End If
@@ -116,7 +116,7 @@ Partial Public Class AddMovie
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             ElseIf Mid(strPhotoUrl, Len(strPhotoUrl) - 2, 3) = "gif" Then
                                 lblStatus.Text = LocalizationString(10074)
@@ -129,10 +129,10 @@ Partial Public Class AddMovie
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
-                        Else
+                        ElseIf InStr(strSource, "<a name=""headshot") > 0 Then
                             Dim intPosPhotoStart, intPosPhotoEnd As Integer
                             Dim strPhotoUrl As String
                             intPosPhotoStart = InStr(InStr(strSource, "<a name=""headshot"), strSource, "src=") + 5
@@ -150,7 +150,7 @@ Partial Public Class AddMovie
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & strRoot & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
                         End If
