@@ -155,7 +155,8 @@ Namespace System.Data.OleDb
                                                                  aryLiterals.Add(m.Value)
                                                                  Return ChrW(1) & (aryLiterals.Count - 1) & ChrW(2)
                                                              End Function)
-            strSql = Regex.Replace(strSql, "#([^#]+)#", Function(m As Match) "'" & DateTime.Parse(m.Groups(1).Value, CultureInfo.CurrentCulture).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'")
+            ' Jet reads a #date# literal in US order (month/day/year) or as yyyy-MM-dd, whatever the locale.
+            strSql = Regex.Replace(strSql, "#([^#]+)#", Function(m As Match) "'" & DateTime.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'")
             strSql = Regex.Replace(strSql, "\bTrue\b", "-1", RegexOptions.IgnoreCase)
             strSql = Regex.Replace(strSql, "\bFalse\b", "0", RegexOptions.IgnoreCase)
             strSql = Regex.Replace(strSql, "@\w+", "?")

@@ -153,9 +153,14 @@ Public Class ManageTests
                     Assert.Equal(New Drawing.Size(300, 420), frm.picCover.Image.Size)
                     frm.txtLocalTitle.Text = "Alien (Director's Cut)"
                     frm.txtRating.Text = "9"
+                    ' A French user types the release date day first.
+                    frm.txtDVDRelease.Text = "18/07/1986"
+                    Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+                    Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
                     Using New Answers(strFolder)
                         frm.btnAddTitle.PerformClick()
                     End Using
+                    Threading.Thread.CurrentThread.CurrentCulture = objCulture
                     Assert.Equal({"Alien (Director's Cut)", "Aliens"}, frm.cmbMovies.Items.Cast(Of String)())
                     Assert.Equal("", frm.txtLocalTitle.Text)
                     frm.cmbMovies.SelectedIndex = 0
@@ -172,6 +177,7 @@ Public Class ManageTests
                 End Sub)
         Dim strRow As String = Sql(strInstall, "SELECT nvcLocalTitle, intRating, nvcFolder, intCertification, nvcCover FROM tblTitles WHERE intId = 1;")
         Assert.StartsWith("Alien (Director's Cut)|9|" & strFolder & "|5|", strRow)
+        Assert.Equal("1986-07-18 00:00:00", Sql(strInstall, "SELECT datDVDRelease FROM tblTitles WHERE intId = 1;"))
         Assert.Contains("tmb" & strRow.Split("|"c)(4) & ".jpg", Covers(strInstall))
         Assert.Equal("|0|4|", Sql(strInstall, "SELECT nvcFolder, bitOnline, intOfflineNumber, nvcCover FROM tblTitles WHERE intId = 2;"))
     End Sub
