@@ -85,6 +85,7 @@ Partial Public Class AddMovie
         ' nothing is fetched.
         If Len(txtSearch.Text) > 1 Then
             aryMovieIds.Clear()
+            lstResults.Items.Clear()
 
             ' Inform user
             lblStatus.Text = LocalizationString(10037)
@@ -106,8 +107,8 @@ Partial Public Class AddMovie
                 MsgBox(LocalizationString(10131))
             End Try
 
-            ' An empty result means the download failed and was already reported, so the list is
-            ' left untouched.
+            ' An empty result means the download failed and was already reported, so the list
+            ' stays empty.
             If Not strSearchResults = "" Then
 
                 ' Inform user
@@ -193,6 +194,7 @@ Partial Public Class AddMovie
     Private Sub PerformSearchFR()
         If Len(txtSearch.Text) > 1 Then
             aryMovieIds.Clear()
+            lstResults.Items.Clear()
 
             ' Inform user
             lblStatus.Text = LocalizationString(10037)
@@ -238,9 +240,9 @@ Partial Public Class AddMovie
 
                         ' Add title to result list
                         Dim strStart As String
-                        ' The full anchor, built from the id just read, points to the start of
-                        ' this film's title text. The title runs up to "</h4>".
-                        strStart = "<h4><a href=""/film/fichefilm_gen_cfilm=" & value & ".html"" class=""link1"">"
+                        ' The full anchor, up to the ">" after the id just read, points to the
+                        ' start of this film's title text. The title runs up to "</h4>".
+                        strStart = Mid(strSearchResults, intStartTag, InStr(intEndTag, strSearchResults, ">") - intStartTag + 1)
                         intStartTag = InStr(intPosition, strSearchResults, strStart)
                         intEndTag = InStr(intStartTag, strSearchResults, "</h4>")
                         value = Mid(strSearchResults, intStartTag + Len(strStart), intEndTag - (intStartTag + Len(strStart)))
@@ -282,6 +284,7 @@ Partial Public Class AddMovie
     Private Sub PerformSearchDK()
         If Len(txtSearch.Text) > 1 Then
             aryMovieIds.Clear()
+            lstResults.Items.Clear()
 
             ' Inform user
             lblStatus.Text = LocalizationString(10037)
@@ -317,9 +320,9 @@ Partial Public Class AddMovie
                 ' Add movies to list
                 lstResults.Items.Clear()
                 ' Scanning starts at the results table header, so dvd_id links before it are not
-                ' read.
+                ' read. A reply without the header has no results.
                 Dim intPosition As Object = InStr(strSearchResults, "Tabeloverskrift1")
-                Do While InStr(intPosition, strSearchResults, "film_fakta.asp?dvd_id=") > 0
+                Do While intPosition > 0 AndAlso InStr(intPosition, strSearchResults, "film_fakta.asp?dvd_id=") > 0
 
                     ' Extract movie ID
                     intStartTag = InStr(intPosition, strSearchResults, "film_fakta.asp?dvd_id=") + 22

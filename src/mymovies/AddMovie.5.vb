@@ -61,7 +61,8 @@ Partial Public Class AddMovie
                     'content and write them into the text fields
 
                     'calculate position of Title
-                    i = InStr(WebContent, "class=""title"">") + 14
+                    i = InStr(WebContent, "class=""title"">")
+                    If i > 0 Then i = i + 14
                     'calculate position of the next <
                     If i > 0 Then k = InStr(i, WebContent, "<") Else k = 0
                     ' The offset 14 is the length of `class="title">`. The title runs to the next
@@ -71,8 +72,9 @@ Partial Public Class AddMovie
                     If i > 0 Then strTmpLocalTitle = Trim(Mid(WebContent, i, k - i))
 
                     ' The year is the text after the first ">" that follows "/Years/", up to the
-                    ' next "<".
-                    i = InStr(InStr(WebContent, "/Years/"), WebContent, ">") + 1
+                    ' next "<". Without a year link i is 0 and the year stays "0000".
+                    i = InStr(WebContent, "/Years/")
+                    If i > 0 Then i = InStr(i, WebContent, ">") + 1
                     If i > 0 Then k = InStr(i, WebContent, "<") Else k = 0
                     ' The page gives one title, so the original title starts as a copy of the
                     ' local title.
@@ -116,7 +118,7 @@ Partial Public Class AddMovie
                             ' The decimal point is swapped for the current culture's separator so
                             ' CDbl can parse it where the separator is a comma, e.g. "7.8" becomes
                             ' "7,8".
-                            DblRating = Replace(DblRating, ".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator)
+                            DblRating = Replace(DblRating, ".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
                         End If
                     End If
 
@@ -177,13 +179,14 @@ Partial Public Class AddMovie
                             'search backwards for the first digit
                             IsDigit = False
                             Temp = 1
-                            ' The scan walks backwards from k - 1, prepending digits until it hits
-                            ' a non-digit, for at most 99 characters. For "82 min", k lands on the
-                            ' space and the scan collects "2" and then "8", giving "82".
+                            ' The scan walks backwards from k - 1, skipping non-digits up to the
+                            ' first digit, then prepending digits until it hits a non-digit, for at
+                            ' most 99 characters. For "82 min", k lands on the space and the scan
+                            ' collects "2" and then "8", giving "82".
                             While IsDigit = False And Temp < 100
                                 If IsNumeric(Mid(WebContent, k - Temp, 1)) Then
                                     strTmpRuntime = Mid(WebContent, k - Temp, 1) & strTmpRuntime
-                                Else
+                                ElseIf strTmpRuntime <> "" Then
                                     IsDigit = True
                                 End If
                                 Temp = Temp + 1
@@ -216,9 +219,9 @@ Partial Public Class AddMovie
 
                             If strTmpMPAARatingCause <> "" Then
                                 ' The offset 6 skips "Rated ", and the rating is the word up to
-                                ' the next space. "Rated PG-13 for violence" gives "PG-13".
+                                ' the next space or the end. "Rated PG-13 for violence" gives "PG-13".
                                 i = InStr(strTmpMPAARatingCause, "Rated") + 6
-                                If i > 0 Then k = InStr(i, strTmpMPAARatingCause, " ") Else k = 0
+                                If i > 0 Then k = InStr(i, strTmpMPAARatingCause & " ", " ") Else k = 0
                                 If i > 0 Then strTmpMpaaRating = Mid(strTmpMPAARatingCause, i, k - i)
                             End If
 
@@ -402,7 +405,7 @@ Partial Public Class AddMovie
                     Dim blnNotFound As Boolean = False
 
                     ' The cast section starts at the first heading found, checked in this order
-                    ' and ignoring case.
+                    ' and ignoring case. A page without any of them has no cast to read.
                     If InStr(LCase(WebContent), "cast overview") > 0 Then
                         tmp = InStr(LCase(WebContent), "cast overview")
                     ElseIf InStr(LCase(WebContent), "credited cast") > 0 Then
@@ -411,6 +414,7 @@ Partial Public Class AddMovie
                         tmp = InStr(LCase(WebContent), "cast:")
                     Else
                         tmp = 0
+                        blnNotFound = True
                     End If
 
                     ' The cast loop stops at the "(more)" link or after 100 passes, whichever

@@ -203,10 +203,11 @@ Public Class Server
             Case "www.videodetective.net"
                 If strPath = "/videoad/adredir.asp" Then Return Fill("<ASX version=""3.0""><ENTRY><REF HREF=""http://www.videodetective.net/video/{trailer}.wmv""/></ENTRY></ASX>", Find("film", "trailer", colValues("publishedid")))
             Case "www.dvd-venner.dk"
+                If strPath = "/filminfo/find_dvd.asp" AndAlso Search(colValues("search")).Count = 0 Then Return "<html><body><p>Ingen film fundet.</p></body></html>"
                 If strPath = "/filminfo/find_dvd.asp" Then Return "<html><body><table><tr><td class=""Tabeloverskrift1"">Titel</td></tr>" & vbLf & FillAll("<tr><td><a href=""film_fakta.asp?dvd_id={dvd}"">{danish}</a></td></tr>", Search(colValues("search"))) & "</table></body></html>"
                 If strPath = "/filminfo/film_fakta.asp" Then Return DkFilm(Find("film", "dvd", colValues("dvd_id")))
             Case "www.allocine.fr"
-                If strPath = "/recherche/" Then Return "<html><body><h3>Films</h3>" & vbLf & FillAll("<h4><a href=""/film/fichefilm_gen_cfilm={allocine}.html"" class=""link1"">{french}</a></h4>", Search(colValues("motcle"))) & "</body></html>"
+                If strPath = "/recherche/" Then Return "<html><body><h3>Films</h3>" & vbLf & FillAll("<h4><a href=""/film/fichefilm_gen_cfilm={allocine}.html"" class=""link1{hitclass}"">{french}</a></h4>", Search(colValues("motcle"))) & "</body></html>"
                 strId = Between(strPath, "/film/fichefilm_gen_cfilm=", ".html")
                 If strId IsNot Nothing Then Return FrFilm(Find("film", "allocine", strId))
                 strId = Between(strPath, "/film/galerie_gen_cfilm=", "&filtre=&page=1.html")
@@ -232,11 +233,11 @@ Public Class Server
         For Each xeCast As XmlElement In xeFilm.SelectNodes("cast")
             strCast &= Fill("<tr><td valign=""top""><a href=""/name/{imdb}/"">{name}</a></td><td valign=""top"" nowrap=""1""> .... </td>", Person(xeCast, "actor")) & Fill("<td valign=""top"">{text()}</td></tr>" & vbLf, xeCast)
         Next
-        Return Fill("<html><head><title>{title}</title><link rel=""canonical"" href=""http://www.imdb.com/title/{imdb}/""></head><body>" & vbLf & "<h1><strong class=""title"">{title} <small>(<a href=""/Years/{year}"">{year}</a>)</small></strong></h1>" & vbLf, xeFilm) &
+        Return Fill("<html><head><title>{title}</title><link rel=""canonical"" href=""http://www.imdb.com/title/{imdb}/""></head><body>" & vbLf & "<h1><strong class=""title"">{title}" & If(V(xeFilm, "year") = "", "", " <small>(<a href=""/Years/{year}"">{year}</a>)</small>") & "</strong></h1>" & vbLf, xeFilm) &
             Fill("<b>Directed by</b><br><a href=""/name/{imdb}/"">{name}</a><br>" & vbLf, Person(xeFilm, "director")) &
             Fill("<b>Genre:</b> <a href=""/Sections/Genres/{genre}/"">{genre}</a><br>" & vbLf & "<b>Tagline:</b> {tagline}<br>" & vbLf & "<b>Plot Outline:</b> {plot}<br>" & vbLf & "<b>User Rating:</b> <b>{rating}/10</b><br>" & vbLf &
-                "<table><tr><td colspan=""3"">Cast overview, first billed only:</td></tr>" & vbLf, xeFilm) & strCast &
-            Fill("</table><a href=""fullcredits#cast"">(more)</a><br>" & vbLf & "<b>Runtime:</b> {runtime} min<br>" & vbLf & If(V(xeFilm, "mpaa") = "", "", "<b><a href=""/mpaa"">MPAA</a>:</b> Rated {mpaa} {cause}.<br>" & vbLf) & "<a href=""/title/{imdb}/trailers"">Trailers</a></body></html>", xeFilm)
+                "<table>" & If(strCast = "", "", "<tr><td colspan=""3"">Cast overview, first billed only:</td></tr>") & vbLf, xeFilm) & strCast &
+            Fill("</table><a href=""fullcredits#cast"">(more)</a><br>" & vbLf & "<b>Runtime:</b> {runtime} min<br>" & vbLf & If(V(xeFilm, "mpaa") = "", "", "<b><a href=""/mpaa"">MPAA</a>:</b> Rated {mpaa}" & If(V(xeFilm, "cause") = "", "", " {cause}.") & "<br>" & vbLf) & "<a href=""/title/{imdb}/trailers"">Trailers</a></body></html>", xeFilm)
     End Function
 
     ' The rating image holds half the rating out of 10, rounded: ratings_3.5.gif for 7.4.

@@ -54,6 +54,28 @@ Public Class LookupTests
             End Sub)
     End Sub
 
+    ' A title page without a year link, without a cast heading, and with nothing after the MPAA rating.
+    <Fact>
+    Public Sub LoadsAnEnglishPageWithoutYearCastOrRatingCause()
+        NewInstall()
+        Run(Sub(frm)
+                Search(frm, "English", "the quiet orchard")
+                Assert.Equal("The Quiet Orchard|The Quiet Orchard|0||Drama|6|101|Every tree remembers.|An old farmer teaches his granddaughter to graft apple trees.|R|Rated R||http://www.imdb.com/title/tt1017001|Julien Moreau|Julien Moreau wrote crime novels before directing thrillers.", Loaded(frm))
+            End Sub)
+    End Sub
+
+    ' A French hit whose anchor has another class, and a Danish reply without hits (no results table).
+    <Fact>
+    Public Sub SearchesRepliesOfOtherMarkupOrWithoutHits()
+        NewInstall()
+        Run(Sub(frm)
+                Search(frm, "Français", "silencieux")
+                Assert.Equal({"Le Port silencieux", "Le Verger silencieux"}, frm.lstResults.Items.Cast(Of String)())
+                Search(frm, "Dansk", "casablanca")
+                Assert.Empty(frm.lstResults.Items)
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub SearchesAndLoadsInDansk()
         NewInstall()
