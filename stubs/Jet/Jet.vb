@@ -37,8 +37,11 @@ Namespace System.Data.OleDb
         Public Property Connection As OleDbConnection
         Public Property CommandText As String
         Public ReadOnly Property Parameters As New OleDbParameterCollection
+        ' As in OleDb, a command runs nothing while a reader it opened is still open.
+        Private objOpenReader As OleDbDataReader
 
         Private Function Prepare() As SqliteCommand
+            If objOpenReader IsNot Nothing AndAlso objOpenReader.bolOpen Then Throw New InvalidOperationException("There is already an open DataReader associated with this Command which must be closed first.")
             If Connection Is Nothing OrElse Connection.objSqlite Is Nothing Then Throw New InvalidOperationException("The connection is not open.")
             Dim objCommand As SqliteCommand = Connection.objSqlite.CreateCommand()
             objCommand.CommandText = JetSql.Translate(CommandText)
@@ -57,15 +60,17 @@ Namespace System.Data.OleDb
         Public Function ExecuteReader() As OleDbDataReader
             Using objCommand As SqliteCommand = Prepare()
                 Using objReader As SqliteDataReader = objCommand.ExecuteReader()
-                    Return New OleDbDataReader(objReader)
+                    objOpenReader = New OleDbDataReader(objReader)
+                    Return objOpenReader
                 End Using
             End Using
         End Function
 
         Public Function ExecuteScalar() As Object
             Dim objReader As OleDbDataReader = ExecuteReader()
-            If Not objReader.Read() Then Return Nothing
-            Return objReader.GetValue(0)
+            Dim objValue As Object = If(objReader.Read(), objReader.GetValue(0), Nothing)
+            objReader.Close()
+            Return objValue
         End Function
     End Class
 
@@ -85,6 +90,7 @@ Namespace System.Data.OleDb
         Friend ReadOnly aryNames As New List(Of String)
         Private ReadOnly aryRows As New List(Of Object())
         Private intRow As Integer = -1
+        Friend bolOpen As Boolean = True
 
         Friend Sub New(ByVal objReader As SqliteDataReader)
             For i As Integer = 0 To objReader.FieldCount - 1
@@ -117,6 +123,7 @@ Namespace System.Data.OleDb
         End Function
 
         Public Sub Close()
+            bolOpen = False
         End Sub
 
         Public Function GetValue(ByVal i As Integer) As Object
