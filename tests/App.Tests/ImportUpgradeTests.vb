@@ -136,12 +136,13 @@ Public Class ImportUpgradeTests
     <Fact>
     Public Sub UpgradesATitleLookedUpInFrench()
         Dim strInstall As String = NewInstall()
-        ' Its page has no cast list to read characters from.
-        Sql(strInstall, "UPDATE tblDatabase SET intVersion = 4; INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, nvcCover) VALUES ('Le Port silencieux', 'http://www.allocine.fr/film/fichefilm_gen_cfilm=7001.html', '');")
+        ' Neither page has a cast list to read characters from, and the second one's rating has no cause after it.
+        Sql(strInstall, "UPDATE tblDatabase SET intVersion = 3; INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, nvcCover) VALUES ('Le Port silencieux', 'http://www.allocine.fr/film/fichefilm_gen_cfilm=7001.html', ''), ('The Quiet Orchard', 'http://www.imdb.com/title/tt1017001', '');")
         Using objDialogs As New Dialogs
             RunMain(Sub(frm) Assert.Equal("9|0", Sql(strInstall, "SELECT intVersion, intAmountReached FROM tblDatabase;")))
             Assert.Equal("Update of cover images finished.", objDialogs.Messages.Last())
         End Using
+        Assert.Equal({"Le Port silencieux|Unrated", "The Quiet Orchard|R"}, Rows(strInstall, "SELECT nvcLocalTitle, c.nvcName FROM tblTitles t, tblCertifications c WHERE c.intID = t.intCertification ORDER BY 1;"))
     End Sub
 
     <Fact>
