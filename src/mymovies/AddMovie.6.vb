@@ -158,7 +158,7 @@ Partial Public Class AddMovie
                 End If
 
                 'Get Description
-                intTitleStart = InStr(InStr(intTitleStart, strResults, "<div align=""right"">"), strResults, "</div>") + 7
+                intTitleStart = InStr(InStr(InStr(strResults, "Mere info:"), strResults, "<div align=""right"">"), strResults, "</div>") + 7
                 intTitleEnd = InStr(intTitleStart, strResults, "</td>")
                 strDescription = Mid(strResults, intTitleStart, intTitleEnd - intTitleStart)
                 ' A slice containing FFFFFF is treated as having no description.
@@ -271,7 +271,7 @@ Partial Public Class AddMovie
 
                             intImdbId = CType(Mid(strImdbUrl, InStr(strImdbUrl, "?") + 1), Integer)
 
-                            strImdbUrl = "http://www.imdb.com/title/tt" & CType(intImdbId, String)
+                            strImdbUrl = "http://www.imdb.com/title/tt" & Format(intImdbId, "0000000")
                         End If
 
                         Dim strMoviePage3 As String
@@ -420,6 +420,8 @@ Partial Public Class AddMovie
                             iStartPos = InStr(LCase(strMoviePage), "credited cast")
                         ElseIf InStr(LCase(strMoviePage), "cast:") > 0 Then
                             iStartPos = InStr(LCase(strMoviePage), "cast:")
+                        Else
+                            bQuit = True
                         End If
 
                         ' At most 100 cast links are read. The "(more)" link ends the list early.
@@ -556,6 +558,7 @@ Partial Public Class AddMovie
                 txtMPAARatingCause.Text = StripeString(strMPAARatingCause)
                 lblStatus.Text = LocalizationString(10057)
             End If
+            wcResult.Dispose()
         Else
             ' Reached only when no search result is selected.
             MsgBox(LocalizationString(10058))

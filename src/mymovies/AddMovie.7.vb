@@ -107,10 +107,12 @@ Partial Public Class AddMovie
                     ' Go on with description
                     strDescriptions = Extract(strPageData, "<h3><b>Synopsis</b></h3>", "</h4></div></td>")
                     ' Line breaks and tabs are removed before Vire_balise, so the only breaks left
-                    ' come from <BR> tags.
+                    ' come from <BR> tags. They become <br> again, as StripeMultilineString drops
+                    ' bare line breaks.
                     strDescriptions = Replace(strDescriptions, vbCrLf, "")
                     strDescriptions = Replace(strDescriptions, vbTab, "")
                     strDescriptions = Vire_balise(strDescriptions)
+                    strDescriptions = Replace(strDescriptions, vbCrLf, "<br>")
                     strDescriptions = Trim(strDescriptions)
                     ' The tagline gets the same text as the description.
                     strTagline = strDescriptions
@@ -150,7 +152,7 @@ Partial Public Class AddMovie
                     strDirector = Extract(strPageData, "<h4>Réalisé par ", "</a>")
 
                     strDirectorUrl = Extract(strDirector, "href=""", """")
-                    strDirectorUrl = "http://www.allocine.fr" & strDirectorUrl
+                    If strDirectorUrl <> "" Then strDirectorUrl = "http://www.allocine.fr" & strDirectorUrl
 
                     strDirector = Vire_balise(strDirector)
                     idx2 = InStr(strDirectorUrl, strDirector)
@@ -288,6 +290,7 @@ Partial Public Class AddMovie
                     MsgBox(LocalizationString(10056) & ex2.Message)
                 End Try
             End If
+            myWebClient.Dispose()
         Else
             MsgBox(LocalizationString(10058))
         End If
@@ -374,6 +377,8 @@ L0:
             iTagStart = InStr(1, str, "<")
             If iTagStart <> 0 Then
                 iTagEnd = InStr(iTagStart, str, ">")
+                ' A "<" with no ">" after it starts no tag, so the text from it on stays.
+                If iTagEnd = 0 Then Exit Do
                 strBefore = Mid(str, 1, iTagStart - 1)
                 strAfter = Mid(str, iTagEnd + 1, Len(str) - iTagEnd)
                 str = strBefore & strAfter

@@ -149,6 +149,7 @@ Public Class ImportCover
         ' Needs at least two characters before searching.
         If Len(txtSearch.Text) > 1 Then
             aryMovieUrls.Clear()
+            lstResults.Items.Clear()
 
             lblStatus.Text = LocalizationString(10037)
             Application.DoEvents()
@@ -171,8 +172,6 @@ Public Class ImportCover
             End Try
 
             If Not strData = "" Then
-                lstResults.Items.Clear()
-
                 Dim j As Integer
                 Dim intOffset As Integer = 1
 
@@ -186,6 +185,8 @@ Public Class ImportCover
                     Dim strMovie As String
 
                     intAmazonId = InStr(intOffset, strData, "/exec/obidos/tg/detail")
+                    ' A marker with no detail link after it, such as a last one, ends the hits.
+                    If intAmazonId = 0 Then Exit Do
                     j = InStr(intAmazonId, strData, ">")
                     strId = Mid(strData, intAmazonId, j - intAmazonId)
 
@@ -209,6 +210,7 @@ Public Class ImportCover
                 ' Puts the result count in place of %1.
                 lblStatus.Text = Replace(LocalizationString(10140), "%1", lstResults.Items.Count)
             End If
+            objWebClient.Dispose()
         Else
             MsgBox(LocalizationString(10043))
         End If
@@ -241,20 +243,27 @@ Public Class ImportCover
             If InStr(strData, "see larger picture") <> 0 Then
 
                 ' The cover address is the href of the first link after the cover table cell.
-                ' Adding Len("<a href=""") skips past the opening quote.
-                intAmazonId = InStr(InStr(strData, "<table border=0 align=left><tr><td valign=top align=center>"), strData, "<a href=") + Len("<a href=""")
-                i = InStr(intAmazonId, strData, """>")
+                ' Adding Len("<a href=""") skips past the opening quote. Without that cell, or
+                ' when the picture cannot be downloaded, no cover is found as below.
+                Try
+                    intAmazonId = InStr(InStr(strData, "<table border=0 align=left><tr><td valign=top align=center>"), strData, "<a href=") + Len("<a href=""")
+                    i = InStr(intAmazonId, strData, """>")
 
-                lblStatus.Text = LocalizationString(10132)
-                Application.DoEvents()
-                picCover.Image = Image.FromStream(New IO.MemoryStream(objWebClient.DownloadData(Mid(strData, intAmazonId, i - intAmazonId))))
-                lblStatus.Text = LocalizationString(10133)
-                Application.DoEvents()
+                    lblStatus.Text = LocalizationString(10132)
+                    Application.DoEvents()
+                    picCover.Image = Image.FromStream(New IO.MemoryStream(objWebClient.DownloadData(Mid(strData, intAmazonId, i - intAmazonId))))
+                    lblStatus.Text = LocalizationString(10133)
+                    Application.DoEvents()
+                Catch ex As Exception
+                    picCover.Image = Nothing
+                    MsgBox(LocalizationString(10134))
+                End Try
             Else
                 picCover.Image = Nothing
                 MsgBox(LocalizationString(10134))
             End If
         End If
+        objWebClient.Dispose()
 
     End Sub
 
@@ -269,7 +278,10 @@ Public Class ImportCover
         regKey = regKey.OpenSubKey("Software")
         Dim regSubKey As RegistryKey
         regSubKey = regKey.OpenSubKey("My Movies")
-        Return regSubKey.GetValue("InstallPath", "")
+        regKey.Close()
+        If regSubKey Is Nothing Then Return ""
+        GetInstallPath = regSubKey.GetValue("InstallPath", "")
+        regSubKey.Close()
     End Function
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click

@@ -193,6 +193,11 @@ Public Class Server
 #Region "Pages"
     Private Shared Function Page(ByVal strHost As String, ByVal strPath As String, ByVal colValues As Specialized.NameValueCollection) As String
         Dim aryPath() As String = Split(strPath & "//", "/"), strId As String
+        ' A page that the data file holds whole (<page host= path= and any query or form values>),
+        ' for a shape the templates below do not make: served when all its attributes match.
+        For Each xePage As XmlElement In xmlData.DocumentElement.SelectNodes("page")
+            If xePage.Attributes.Cast(Of XmlAttribute)().All(Function(xaItem) xaItem.Value = If(xaItem.Name = "host", strHost, If(xaItem.Name = "path", strPath, colValues(xaItem.Name)))) Then Return xePage.InnerText
+        Next
         Select Case strHost
             Case "www.imdb.com"
                 If strPath = "/find" Then Return ImdbFind(colValues("q"))

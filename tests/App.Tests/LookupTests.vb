@@ -132,4 +132,49 @@ Public Class LookupTests
                 Assert.Same(objDialogCover, frm.picCover.Image)
             End Sub)
     End Sub
+
+    ' Pages of other shapes (stubs/Web/films.xml): a Danish page that links its film page by the
+    ' older address Title?0100004, a film page with no cast section, a French synopsis with a bare
+    ' "<"; in the cover dialog a store reply whose last marker has no detail link, and a large
+    ' picture that cannot be downloaded.
+    <Fact>
+    Public Sub LoadsPagesOfOtherShapes()
+        NewInstall()
+        Const Keeper As String = "A lighthouse keeper logs every ship that passes his rock."
+        Const Phare As String = "Le gardien d'un phare note chaque navire qui passe : certains hivers, < 5 en tout."
+        Dim aryShown As New List(Of String)
+        Dim objMessages As List(Of String) = Nothing
+        RunMain(Sub(frm)
+                    Using objDialogs As New Dialogs
+                        Search(frm, "Dansk", "fyrt")
+                        Assert.Equal("Fyrtårnet|The Lighthouse|1958|2006-05-10|Drama|6|80||" & Keeper & "|Unrated||http://www.videodetective.net/video/40044.wmv|http://www.imdb.com/title/tt0100004||", Loaded(frm))
+                        Search(frm, "Français", "phare")
+                        Assert.Equal("Le Phare|Fyrtårnet|1958||Drame|5|80|" & Phare & "|" & Phare & "|Unrated|||http://www.allocine.fr/film/fichefilm_gen_cfilm=7004.html||", Loaded(frm))
+                        Dim objTimer As New Timer With {.Interval = 100}
+                        AddHandler objTimer.Tick, Sub()
+                                                      For Each frmCover As mymovies.ImportCover In Application.OpenForms.OfType(Of mymovies.ImportCover)().ToArray()
+                                                          objTimer.Stop()
+                                                          Try
+                                                              frmCover.txtSearch.Text = "lighthouse"
+                                                              frmCover.btnSearch.PerformClick()
+                                                              aryShown.AddRange(frmCover.lstResults.Items.Cast(Of String)())
+                                                              frmCover.lstResults.SelectedIndex = 0
+                                                              aryShown.Add(If(frmCover.picCover.Image Is Nothing, "no cover", "cover"))
+                                                          Catch ex As Exception
+                                                              aryShown.Add(ex.Message)
+                                                          Finally
+                                                              frmCover.btnCancel.PerformClick()
+                                                          End Try
+                                                      Next
+                                                  End Sub
+                        objTimer.Start()
+                        frm.cmbLanguage.SelectedItem = "English"
+                        frm.btnImportCover.PerformClick()
+                        objTimer.Dispose()
+                        objMessages = objDialogs.Messages
+                    End Using
+                End Sub)
+        Assert.Equal({"The Lighthouse", "no cover"}, aryShown)
+        Assert.Equal({"No large cover picture was found for this title."}, objMessages)
+    End Sub
 End Class
