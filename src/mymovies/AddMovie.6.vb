@@ -413,7 +413,8 @@ Partial Public Class AddMovie
                         Dim iStartPos As Integer
 
                         ' The cast section is found by the first heading that matches, compared in
-                        ' lower case. Later markers are used only when earlier ones are absent.
+                        ' lower case. Later markers are used only when earlier ones are absent. With
+                        ' none of them the page lists no cast, and none is read.
                         If InStr(LCase(strMoviePage), "cast overview") > 0 Then
                             iStartPos = InStr(LCase(strMoviePage), "cast overview")
                         ElseIf InStr(LCase(strMoviePage), "credited cast") > 0 Then
