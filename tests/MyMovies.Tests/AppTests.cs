@@ -121,22 +121,12 @@ public class AppTests
     }
 
     [Fact]
-    public void AMovieListFillsOnTheUiThread()
+    public void MovieCastAndPersonListsFillOnTheUiThread()
     {
         var list = new MoviesListViewModel();
         AssertFillsOnTheUiThread(list.Movies, () => list.GetMoviesAsync(MovieInformationEnum.PopularMovies));
-    }
-
-    [Fact]
-    public void ACastListFillsOnTheUiThread()
-    {
         var cast = new MovieMembersViewModel(603, true);
         AssertFillsOnTheUiThread(cast.MovieMembers, cast.LoadMovieMembers);
-    }
-
-    [Fact]
-    public void APersonsMovieListFillsOnTheUiThread()
-    {
         var movies = new PersonMoviesInformationViewModel(138, true);
         AssertFillsOnTheUiThread(movies.PersonMovies, movies.LoadPersonMovies);
     }
