@@ -63,14 +63,14 @@ namespace MyMovies.ViewModels
         /// </summary>
         private async Task LoadMovieCast(int movieId)
         {
-            string movieMembers = await apiConnector.GetdMovieCastAndCrew(movieId);
+            string movieMembers = await apiConnector.GetMovieCastAndCrew(movieId);
             List<MovieMember> movieMembersParsed = await parser.getMovieCastFromJson(movieMembers);
             await SaveMovieMembers(movieMembersParsed);
         }
 
         private async Task LoadMovieCrew(int movieId)
         {
-            string movieMembers = await apiConnector.GetdMovieCastAndCrew(movieId);
+            string movieMembers = await apiConnector.GetMovieCastAndCrew(movieId);
             List<MovieMember> movieMembersParsed = await parser.getMovieCrewFromJson(movieMembers);
             await SaveMovieMembers(movieMembersParsed);
         }
@@ -87,7 +87,7 @@ namespace MyMovies.ViewModels
                 {
                     // The relative image path gets the w500 image base prepended. A null path
                     // leaves only the base URL, since concatenating null adds nothing.
-                    movieMember.ImageUrl = "https://image.tmdb.org/t/p/w500/" + movieMember.ImageUrl;
+                    movieMember.ImageUrl = AppSettings.baseImageUrl + movieMember.ImageUrl;
                     MovieMembers.Add(movieMember);
                 });
             });

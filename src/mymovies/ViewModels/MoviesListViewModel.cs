@@ -77,7 +77,7 @@ namespace MyMovies.ViewModels
                 {
                     // The poster path gets the image base prepended. A null path yields only the
                     // base URL.
-                    movie.ImageUrl = "https://image.tmdb.org/t/p/w500/" + movie.ImageUrl;
+                    movie.ImageUrl = AppSettings.baseImageUrl + movie.ImageUrl;
                     Movies.Add(movie);
                 });
             });
@@ -102,8 +102,7 @@ namespace MyMovies.ViewModels
 
         private async Task<string> GetMoviesJsonAsync(MovieInformationEnum typeOfMovieInformation, int page)
         {
-            MovieInformationEnum _typeOfMovieInformation = typeOfMovieInformation;
-            switch (_typeOfMovieInformation)
+            switch (typeOfMovieInformation)
             {
                 case MovieInformationEnum.UpcomingMovies:
                     return await apiConnector.GetUpcomingMoviesAsync(page);

@@ -89,7 +89,7 @@ namespace MyMovies.ViewModels
                 {
                     // This prefixes the film poster path, not a profile image. A null path leaves
                     // only the base URL.
-                    personMovie.ImageUrl = "https://image.tmdb.org/t/p/w500/" + personMovie.ImageUrl;
+                    personMovie.ImageUrl = AppSettings.baseImageUrl + personMovie.ImageUrl;
                     PersonMovies.Add(personMovie);
                 });
             });

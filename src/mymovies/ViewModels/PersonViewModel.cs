@@ -42,11 +42,11 @@ namespace MyMovies.ViewModels
         /// </summary>
         public async Task LoadPersonInformation()
         {
-            string personInformation = await apiConnector.GetMovieMemberInformation(movieMemberId);
-            this.personInformation = await parser.getPersonInformationFromJson(personInformation);
+            string personJson = await apiConnector.GetMovieMemberInformation(movieMemberId);
+            this.personInformation = await parser.getPersonInformationFromJson(personJson);
             // The profile path gets the image base prepended. A null path yields only the base
             // URL.
-            this.personInformation.ImageUrl = "https://image.tmdb.org/t/p/w500/" + this.personInformation.ImageUrl;
+            this.personInformation.ImageUrl = AppSettings.baseImageUrl + this.personInformation.ImageUrl;
             // Assigning through the property raises the change notification. Setting the field
             // alone would not update bindings.
             PersonInformation = this.personInformation;

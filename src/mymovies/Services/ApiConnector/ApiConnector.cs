@@ -32,7 +32,7 @@ namespace MyMovies.Services.ApiConnector
             return await DoRequest(url);
         }
 
-        public async Task<string> GetdMovieCastAndCrew(int movieId)
+        public async Task<string> GetMovieCastAndCrew(int movieId)
         {
             // baseMoviesUrl is joined directly to the id, so it must end where the id belongs.
             string url = AppSettings.baseMoviesUrl + movieId + "/credits?api_key=" + AppSettings.apiKey;

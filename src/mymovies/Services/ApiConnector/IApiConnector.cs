@@ -10,7 +10,7 @@ namespace MyMovies.Services.ApiConnector
         Task<string> GetUpcomingMoviesAsync(int page = 1);
         Task<string> GetTopRatedMovies(int page = 1);
         Task<string> GetPopularMovies(int page = 1);
-        Task<string> GetdMovieCastAndCrew(int movieId);
+        Task<string> GetMovieCastAndCrew(int movieId);
         Task<string> GetMovieMemberInformation(int movieMemberId);
         Task<string> GetPersonMovies(int personId);
     }
