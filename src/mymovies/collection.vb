@@ -351,7 +351,7 @@ Public Class collection
 
         Dim strAccount As String
         Dim strRestriction As String
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim intMaxRestriction As Integer
 
@@ -369,22 +369,22 @@ Public Class collection
 
             sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
             sqlConnection.Open()
-            createScmFromDb = sqlConnection.CreateCommand
-            createScmFromDb.Connection = sqlConnection
+            sqlCommand = sqlConnection.CreateCommand
+            sqlCommand.Connection = sqlConnection
 
             ' An empty restriction selects the first row of the descending sort, which is the
             ' highest intSort in the table, so every certification passes.
             If strRestriction <> "" Then
                 ' Certification names are matched exactly as stored in tblCertifications.nvcName.
-                createScmFromDb.CommandText = "SELECT intSort FROM tblCertifications WHERE nvcName = ?"
-                createScmFromDb.Parameters.AddWithValue("@nvcName", strRestriction)
+                sqlCommand.CommandText = "SELECT intSort FROM tblCertifications WHERE nvcName = ?"
+                sqlCommand.Parameters.AddWithValue("@nvcName", strRestriction)
             Else
-                createScmFromDb.CommandText = "SELECT intSort FROM tblCertifications ORDER BY intSort DESC;"
+                sqlCommand.CommandText = "SELECT intSort FROM tblCertifications ORDER BY intSort DESC;"
             End If
 
             ' When the name matches no certification, ExecuteScalar returns Nothing, which
             ' converts to 0. Only titles with intSort <= 0 then pass.
-            intMaxRestriction = createScmFromDb.ExecuteScalar
+            intMaxRestriction = sqlCommand.ExecuteScalar
 
             ' Close connection
             sqlConnection.Close()
@@ -433,7 +433,7 @@ Public Class collection
         Dim keyName As String
 
         Dim devName As String
-        Dim qvNames As String
+        Dim devArray As String
         Dim userName As String
 
         regSubKey = regKey.OpenSubKey(c_sKEY)
@@ -449,8 +449,8 @@ Public Class collection
                 devName = regDeviceKey.GetValue("DvcFN")
                 userName = regDeviceKey.GetValue("DvcUserAcct")
 
-                qvNames = "new Array('" & devName & "','" & userName & "')"
-                GetExtenderDevices = GetExtenderDevices & qvNames & "|"
+                devArray = "new Array('" & devName & "','" & userName & "')"
+                GetExtenderDevices = GetExtenderDevices & devArray & "|"
             Next
         End If
 
@@ -495,7 +495,7 @@ Public Class collection
         ' Decides by the position of the title's certification name in a fixed list, compared
         ' against intMaxAllowed. intMaxAllowed is a list position, not a tblCertifications.intSort
         ' value.
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim dbrTemp As OleDbDataReader
 
@@ -507,10 +507,10 @@ Public Class collection
         sqlConnection.Open()
 
         ' Get rating of title
-        createScmFromDb = sqlConnection.CreateCommand
-        createScmFromDb.CommandText = "SELECT tblCertifications.nvcName FROM tblCertifications, tblTitles WHERE tblTitles.intCertification = tblCertifications.intId AND tblTitles.intId = " & intTitle & ";"
+        sqlCommand = sqlConnection.CreateCommand
+        sqlCommand.CommandText = "SELECT tblCertifications.nvcName FROM tblCertifications, tblTitles WHERE tblTitles.intCertification = tblCertifications.intId AND tblTitles.intId = " & intTitle & ";"
 
-        dbrTemp = createScmFromDb.ExecuteReader()
+        dbrTemp = sqlCommand.ExecuteReader()
 
         If dbrTemp.Read Then
 
@@ -582,17 +582,17 @@ Public Class collection
         ' Returns "movies" when the ProgramTitle key is absent, but "" when the key exists without
         ' a value.
         Dim xmlConfig As New XmlDocument
-        Dim xnodLanguage As XmlNode
+        Dim xnodProgramTitle As XmlNode
 
         ' Load config file
         xmlConfig.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' Find setting
-        xnodLanguage = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramTitle']")
+        xnodProgramTitle = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramTitle']")
 
         ' Return
-        If Not xnodLanguage Is Nothing Then
-            Return GetNodeAttribute(xnodLanguage, "value", "")
+        If Not xnodProgramTitle Is Nothing Then
+            Return GetNodeAttribute(xnodProgramTitle, "value", "")
         Else
             Return "movies"
         End If
@@ -606,17 +606,17 @@ Public Class collection
     Private Function GetDaemonInstallPath() As String
 
         Dim xmlConfig As New XmlDocument
-        Dim xnodLanguage As XmlNode
+        Dim xnodDaemonPath As XmlNode
 
         ' Load config file
         xmlConfig.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' Find setting
-        xnodLanguage = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'D-Tools']")
+        xnodDaemonPath = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'D-Tools']")
 
         ' Return
-        If Not xnodLanguage Is Nothing Then
-            Return GetNodeAttribute(xnodLanguage, "value", "")
+        If Not xnodDaemonPath Is Nothing Then
+            Return GetNodeAttribute(xnodDaemonPath, "value", "")
         Else
             Return Nothing
         End If
@@ -640,7 +640,7 @@ Public Class collection
 
             regValue = regSubKey.GetValue("", Nothing)
 
-            ' Strip slug and the "%1" placeholder that comes with it.
+            ' Strip the "%1" placeholder and the space before it.
             Return regValue.Replace(" %1", "")
 
         End If
@@ -655,17 +655,17 @@ Public Class collection
     Public Function GetTrailerQuality() As String
 
         Dim xmlConfig As New XmlDocument
-        Dim xnodLanguage As XmlNode
+        Dim xnodTrailerQuality As XmlNode
 
         ' Load config file
         xmlConfig.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' Find setting
-        xnodLanguage = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'TrailerQuality']")
+        xnodTrailerQuality = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'TrailerQuality']")
 
         ' Return
-        If Not xnodLanguage Is Nothing Then
-            Return GetNodeAttribute(xnodLanguage, "value", "")
+        If Not xnodTrailerQuality Is Nothing Then
+            Return GetNodeAttribute(xnodTrailerQuality, "value", "")
         Else
             ' Default
             Return "56"
@@ -728,15 +728,15 @@ Public Class collection
         ' Result codes: a path when something playable is found, "" when the folder has nothing
         ' usable, "-2|text" when the folder is missing, "-3|text" on an exception, "-4" for an
         ' empty folder value, "-5" when no folder value comes back.
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim strFolder As String
         sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
         sqlConnection.Open()
-        createScmFromDb = sqlConnection.CreateCommand
-        createScmFromDb.Connection = sqlConnection
-        createScmFromDb.CommandText = "SELECT nvcFolder FROM tblTitles WHERE intId = " & intTitle
-        Dim objFolder As Object = createScmFromDb.ExecuteScalar
+        sqlCommand = sqlConnection.CreateCommand
+        sqlCommand.Connection = sqlConnection
+        sqlCommand.CommandText = "SELECT nvcFolder FROM tblTitles WHERE intId = " & intTitle
+        Dim objFolder As Object = sqlCommand.ExecuteScalar
         ' A NULL folder field reads as an empty one.
         If IsDBNull(objFolder) Then strFolder = "" Else strFolder = objFolder
         sqlConnection.Close()
@@ -891,8 +891,8 @@ Public Class collection
         End If
     End Function
     ''' <summary>
-    ''' Writes under HKLM, so the process needs write access there. Every missing key on the path is
-    ''' created. Running it again only rewrites the same values.
+    ''' Writes under HKLM, so the process needs write access there. Every missing key below the Media
+    ''' Center key is created. Running it again only rewrites the same values.
     ''' </summary>
     Public Sub RegisterPlayback()
 
@@ -901,7 +901,7 @@ Public Class collection
         Dim regSubKey2 As RegistryKey
         Dim regSubKey3 As RegistryKey
 
-        ' Open MyMovies key in Media Center registry
+        ' Open Media Center key
         regSubKey = regKey.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center", True)
         ' Without the Media Center key nothing is registered and no error is raised.
         If Not regSubKey Is Nothing Then
@@ -962,7 +962,7 @@ Public Class collection
     End Sub
 
     ''' <summary>
-    ''' Removes what RegisterPlayback wrote. Keys it created stay in place.
+    ''' Removes what RegisterPlayback wrote, with its Handlers\MyMovies key. The other keys it created stay.
     ''' </summary>
     Public Sub UnregisterPlayback()
 
@@ -971,7 +971,7 @@ Public Class collection
         Dim regSubKey2 As RegistryKey
         Dim regSubKey3 As RegistryKey
 
-        ' Open MyMovies key in Media Center registry
+        ' Open Media Center key
         regSubKey = regKey.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
         If Not regSubKey Is Nothing Then
 
@@ -1077,8 +1077,8 @@ Public Class collection
 
         'Win-M
         keybd_event(VK_LWIN, 0, Nothing, Nothing)
-        keybd_event(&H4D, 0, 0, Nothing)
-        keybd_event(&H4D, 0, KEYEVENTF_KEYUP, Nothing)
+        keybd_event(Keys.M, 0, 0, Nothing)
+        keybd_event(Keys.M, 0, KEYEVENTF_KEYUP, Nothing)
         keybd_event(VK_LWIN, 0, KEYEVENTF_KEYUP, Nothing)
 
     End Sub
@@ -1116,20 +1116,20 @@ Public Class collection
 
         ' intWatched goes into the UPDATE as a number, and 0 clears the flag. An unknown intTitle
         ' updates no rows and raises no error.
-        Dim commandoScm_AddTempMovie As OleDb.OleDbCommand
-        Dim connectionScm As OleDbConnection
+        Dim sqlCommand As OleDb.OleDbCommand
+        Dim sqlConnection As OleDbConnection
 
         ' Open connection
-        connectionScm = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
-        connectionScm.Open()
+        sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
+        sqlConnection.Open()
 
         ' Update watched status of title
-        commandoScm_AddTempMovie = connectionScm.CreateCommand
-        commandoScm_AddTempMovie.CommandText = "UPDATE tblTitles SET bitWatched = " & intWatched & " WHERE intId = " & intTitle
-        commandoScm_AddTempMovie.ExecuteNonQuery()
+        sqlCommand = sqlConnection.CreateCommand
+        sqlCommand.CommandText = "UPDATE tblTitles SET bitWatched = " & intWatched & " WHERE intId = " & intTitle
+        sqlCommand.ExecuteNonQuery()
 
         ' Close connection
-        connectionScm.Close()
+        sqlConnection.Close()
 
     End Function
 
@@ -1226,15 +1226,15 @@ Public Class collection
 
     ''' <summary>
     ''' Counts search hits, capped at 50 to match the TOP 50 in GetFocusSearchTable. Only the Titles
-    ''' count applies the certification limit. An unknown mode returns 0 without opening the
-    ''' database.
+    ''' count applies the certification limit. An unknown mode returns 0 without running a count
+    ''' query.
     ''' </summary>
     Public Function GetSearchCollectionItems(ByVal strSearchMode As String, ByVal strSearchString As String, Optional ByVal bolRestricted As Boolean = True) As Integer
 
         Dim intMaxRestriction As Integer
         Dim intCollectionItems As Integer
         Dim sqlConnection As OleDbConnection
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         If bolRestricted = True Then
             intMaxRestriction = GetMaxRestriction()
         Else
@@ -1246,15 +1246,15 @@ Public Class collection
             Case "Titles"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
+                sqlCommand = sqlConnection.CreateCommand
                 ' The join on tblCertifications means titles without a matching certification row
                 ' are never counted.
-                createScmFromDb.CommandText = "SELECT Count(tblTitles.intId) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND (tblTitles.nvcLocalTitle LIKE ? OR tblTitles.nvcOriginalTitle LIKE ?)"
+                sqlCommand.CommandText = "SELECT Count(tblTitles.intId) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND (tblTitles.nvcLocalTitle LIKE ? OR tblTitles.nvcOriginalTitle LIKE ?)"
                 ' OleDb binds ? placeholders by position, not by name. These two parameters must
                 ' stay in the same order as the two LIKE clauses.
-                createScmFromDb.Parameters.AddWithValue("@LocalTitle", "%" & strSearchString & "%")
-                createScmFromDb.Parameters.AddWithValue("@OriginalTitle", "%" & strSearchString & "%")
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                sqlCommand.Parameters.AddWithValue("@LocalTitle", "%" & strSearchString & "%")
+                sqlCommand.Parameters.AddWithValue("@OriginalTitle", "%" & strSearchString & "%")
+                intCollectionItems = sqlCommand.ExecuteScalar
                 ' Capped so the count never exceeds the rows returned by the TOP 50 listing.
                 If intCollectionItems > 50 Then intCollectionItems = 50
                 sqlConnection.Close()
@@ -1263,10 +1263,10 @@ Public Class collection
             Case "Actors"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
-                createScmFromDb.CommandText = "SELECT Count(intId) FROM tblActors WHERE nvcName LIKE ?"
-                createScmFromDb.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                sqlCommand = sqlConnection.CreateCommand
+                sqlCommand.CommandText = "SELECT Count(intId) FROM tblActors WHERE nvcName LIKE ?"
+                sqlCommand.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
+                intCollectionItems = sqlCommand.ExecuteScalar
                 If intCollectionItems > 50 Then intCollectionItems = 50
                 sqlConnection.Close()
                 Return intCollectionItems
@@ -1274,10 +1274,10 @@ Public Class collection
             Case "Directors"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
-                createScmFromDb.CommandText = "SELECT Count(intId) FROM tblDirectors WHERE nvcName LIKE ?"
-                createScmFromDb.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                sqlCommand = sqlConnection.CreateCommand
+                sqlCommand.CommandText = "SELECT Count(intId) FROM tblDirectors WHERE nvcName LIKE ?"
+                sqlCommand.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
+                intCollectionItems = sqlCommand.ExecuteScalar
                 If intCollectionItems > 50 Then intCollectionItems = 50
                 sqlConnection.Close()
                 Return intCollectionItems
@@ -1304,7 +1304,7 @@ Public Class collection
         Dim intMaxRestriction As Integer
         Dim intCollectionItems As Integer
         Dim sqlConnection As OleDbConnection
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         If bolRestricted = True Then
             intMaxRestriction = GetMaxRestriction()
         Else
@@ -1316,85 +1316,85 @@ Public Class collection
             Case "Titles"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
+                sqlCommand = sqlConnection.CreateCommand
                 Select Case strFilterType
                     Case "Actor"
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intId) FROM tblTitles, tblActors, tblTitleActor, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblActors.intId = ?" & strOnlyOnline
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intId) FROM tblTitles, tblActors, tblTitleActor, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblActors.intId = ?" & strOnlyOnline
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Director"
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intDirector = ?" & strOnlyOnline
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intDirector = ?" & strOnlyOnline
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Genre"
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intGenre = ?" & strOnlyOnline
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intGenre = ?" & strOnlyOnline
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Year"
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intProductionYear = ?" & strOnlyOnline
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND intProductionYear = ?" & strOnlyOnline
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Online"
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND bitOnline = ?" & strOnlyOnline
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND bitOnline = ?" & strOnlyOnline
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Watched"
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND bitWatched = ?" & strOnlyOnline
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND bitWatched = ?" & strOnlyOnline
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "LastAdded"
                         ' The subquery restricts the count to at most 50 titles. strOnlyOnline
                         ' applies both inside and outside the subquery.
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intId) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT TOP 50 tblTitles.intID FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & ")" & strOnlyOnline
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intId) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT TOP 50 tblTitles.intID FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & ")" & strOnlyOnline
                     Case Else
-                        createScmFromDb.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intID <> 0" & strOnlyOnline
+                        sqlCommand.CommandText = "SELECT Count(tblTitles.intID) FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intID <> 0" & strOnlyOnline
                 End Select
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                intCollectionItems = sqlCommand.ExecuteScalar
                 sqlConnection.Close()
                 Return intCollectionItems
 
             Case "Actors"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
-                createScmFromDb.Connection = sqlConnection
+                sqlCommand = sqlConnection.CreateCommand
+                sqlCommand.Connection = sqlConnection
                 Select Case strFilterType
                     Case "Title"
-                        createScmFromDb.CommandText = "SELECT COUNT(tblActors.intId) FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = ? AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ")"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT COUNT(tblActors.intId) FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = ? AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ")"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case Else
                         ' Without a title filter, only actors linked to at least two titles are
                         ' counted. The Actors listing in GetFocusTable uses the same rule.
-                        createScmFromDb.CommandText = "SELECT COUNT(tblActors.intId) FROM tblActors WHERE (SELECT Count(intTitle) FROM tblTitleActor WHERE intActor = tblActors.IntId) >= 2 AND intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ")"
+                        sqlCommand.CommandText = "SELECT COUNT(tblActors.intId) FROM tblActors WHERE (SELECT Count(intTitle) FROM tblTitleActor WHERE intActor = tblActors.IntId) >= 2 AND intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ")"
                 End Select
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                intCollectionItems = sqlCommand.ExecuteScalar
                 sqlConnection.Close()
                 Return intCollectionItems
 
             Case "Directors"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
-                createScmFromDb.Connection = sqlConnection
+                sqlCommand = sqlConnection.CreateCommand
+                sqlCommand.Connection = sqlConnection
                 ' The Directors count ignores the certification limit and skips directors with an
                 ' empty name, matching the Directors listing.
-                createScmFromDb.CommandText = "SELECT Count(intId) FROM tblDirectors WHERE nvcName <> '' AND intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & ")"
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                sqlCommand.CommandText = "SELECT Count(intId) FROM tblDirectors WHERE nvcName <> '' AND intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & ")"
+                intCollectionItems = sqlCommand.ExecuteScalar
                 sqlConnection.Close()
                 Return intCollectionItems
 
             Case "Genres"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
-                createScmFromDb.Connection = sqlConnection
-                createScmFromDb.CommandText = "SELECT Count(intId) FROM tblGenres WHERE intId IN (SELECT intGenre FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <>0" & strOnlyOnline & ")"
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                sqlCommand = sqlConnection.CreateCommand
+                sqlCommand.Connection = sqlConnection
+                sqlCommand.CommandText = "SELECT Count(intId) FROM tblGenres WHERE intId IN (SELECT intGenre FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <>0" & strOnlyOnline & ")"
+                intCollectionItems = sqlCommand.ExecuteScalar
                 sqlConnection.Close()
                 Return intCollectionItems
 
             Case "Years"
                 sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
                 sqlConnection.Open()
-                createScmFromDb = sqlConnection.CreateCommand
-                createScmFromDb.Connection = sqlConnection
+                sqlCommand = sqlConnection.CreateCommand
+                sqlCommand.Connection = sqlConnection
                 ' Counts distinct production years, not titles.
-                createScmFromDb.CommandText = "SELECT Count(intProductionYear) FROM (SELECT DISTINCT intProductionYear FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & ")"
-                intCollectionItems = createScmFromDb.ExecuteScalar
+                sqlCommand.CommandText = "SELECT Count(intProductionYear) FROM (SELECT DISTINCT intProductionYear FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & ")"
+                intCollectionItems = sqlCommand.ExecuteScalar
                 sqlConnection.Close()
                 Return intCollectionItems
 
@@ -1412,7 +1412,7 @@ Public Class collection
 
         Dim intCollectionItems As Integer
         Dim intMaxRestriction As Integer
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim dbrTemp As OleDbDataReader
 
@@ -1434,12 +1434,12 @@ Public Class collection
         sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
         ' Open connection
         sqlConnection.Open()
-        createScmFromDb = sqlConnection.CreateCommand
+        sqlCommand = sqlConnection.CreateCommand
 
         Dim intNavLeft, intNavRight, intNavUp, intNavDown, intItemId As Integer
         ' These locals hide the fields of the same name, so a search never changes what ItemTitle
         ' returns.
-        Dim strNavLeft, strItemTitle As String
+        Dim strNavArray, strItemTitle As String
 
 
         Select Case strSearchMode
@@ -1447,16 +1447,16 @@ Public Class collection
             Case "Titles"
 
                 ' Initialize titles
-                createScmFromDb.CommandText = "SELECT TOP 50 tblTitles.intId, tblTitles.nvcLocalTitle FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND (tblTitles.nvcLocalTitle LIKE ? OR tblTitles.nvcOriginalTitle LIKE ?) ORDER BY tblTitles.nvcLocalTitle;"
-                createScmFromDb.Parameters.AddWithValue("@LocalTitle", "%" & strSearchString & "%")
-                createScmFromDb.Parameters.AddWithValue("@OriginalTitle", "%" & strSearchString & "%")
+                sqlCommand.CommandText = "SELECT TOP 50 tblTitles.intId, tblTitles.nvcLocalTitle FROM tblTitles, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND (tblTitles.nvcLocalTitle LIKE ? OR tblTitles.nvcOriginalTitle LIKE ?) ORDER BY tblTitles.nvcLocalTitle;"
+                sqlCommand.Parameters.AddWithValue("@LocalTitle", "%" & strSearchString & "%")
+                sqlCommand.Parameters.AddWithValue("@OriginalTitle", "%" & strSearchString & "%")
 
                 ' Initialize item table string
                 strFocusTableHtml = ""
                 strFocusTableHtml = strFocusTableHtml & "<table id=""listTable"" border=""0"" cellpadding=""0"" cellspacing=""3"" Class=""btnButtonTable_dormant"">"
 
                 ' Open Database pointer
-                dbrTemp = createScmFromDb.ExecuteReader()
+                dbrTemp = sqlCommand.ExecuteReader()
 
                 ' Create rows
                 Dim intRows As Integer
@@ -1479,8 +1479,8 @@ Public Class collection
 
                     intItemId = dbrTemp.GetValue(0)
                     If Not dbrTemp.IsDBNull(1) Then strItemTitle = dbrTemp.GetValue(1) Else strItemTitle = ""
-                    strNavLeft = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
-                    strItems = strItems & strNavLeft & "|"
+                    strNavArray = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
+                    strItems = strItems & strNavArray & "|"
                     ' Spaces become &nbsp; and hyphens become &#8209; (non-breaking hyphen), so a
                     ' name never wraps across lines.
                     strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(Net.WebUtility.HtmlEncode(strItemTitle), " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intRows + intColumns & """></span></td></tr>"
@@ -1494,15 +1494,15 @@ Public Class collection
             Case "Actors"
 
                 ' Initialize actors
-                createScmFromDb.CommandText = "SELECT TOP 50 intId, nvcName FROM tblActors WHERE nvcName LIKE ? ORDER BY nvcName;"
-                createScmFromDb.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
+                sqlCommand.CommandText = "SELECT TOP 50 intId, nvcName FROM tblActors WHERE nvcName LIKE ? ORDER BY nvcName;"
+                sqlCommand.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
 
                 ' Initialize item table string
                 strFocusTableHtml = ""
                 strFocusTableHtml = strFocusTableHtml & "<table id=""listTable"" border=""0"" cellpadding=""0"" cellspacing=""3"" Class=""btnButtonTable_dormant"">"
 
                 ' Open Database pointer
-                dbrTemp = createScmFromDb.ExecuteReader()
+                dbrTemp = sqlCommand.ExecuteReader()
 
                 ' Create rows
                 Dim intColumn As Integer
@@ -1519,8 +1519,8 @@ Public Class collection
 
                     intItemId = dbrTemp.GetValue(0)
                     If Not dbrTemp.IsDBNull(1) Then strItemTitle = dbrTemp.GetValue(1) Else strItemTitle = ""
-                    strNavLeft = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
-                    strItems = strItems & strNavLeft & "|"
+                    strNavArray = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
+                    strItems = strItems & strNavArray & "|"
                     strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(Net.WebUtility.HtmlEncode(strItemTitle), " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intColumn + intColumns & """></span></td></tr>"
                 Next
 
@@ -1533,15 +1533,15 @@ Public Class collection
             Case "Directors"
 
                 ' Initialize directors
-                createScmFromDb.CommandText = "SELECT TOP 50 intId, nvcName FROM tblDirectors WHERE nvcName LIKE ? ORDER BY nvcName;"
-                createScmFromDb.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
+                sqlCommand.CommandText = "SELECT TOP 50 intId, nvcName FROM tblDirectors WHERE nvcName LIKE ? ORDER BY nvcName;"
+                sqlCommand.Parameters.AddWithValue("@nvcName", "%" & strSearchString & "%")
 
                 ' Initialize item table string
                 strFocusTableHtml = ""
                 strFocusTableHtml = strFocusTableHtml & "<table id=""listTable"" border=""0"" cellpadding=""0"" cellspacing=""3"" Class=""btnButtonTable_dormant"">"
 
                 ' Open Database pointer
-                dbrTemp = createScmFromDb.ExecuteReader()
+                dbrTemp = sqlCommand.ExecuteReader()
 
                 ' Create rows
                 Dim intColumn As Integer
@@ -1558,8 +1558,8 @@ Public Class collection
 
                     intItemId = dbrTemp.GetValue(0)
                     If Not dbrTemp.IsDBNull(1) Then strItemTitle = dbrTemp.GetValue(1) Else strItemTitle = ""
-                    strNavLeft = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
-                    strItems = strItems & strNavLeft & "|"
+                    strNavArray = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
+                    strItems = strItems & strNavArray & "|"
                     strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Replace(Replace(Net.WebUtility.HtmlEncode(strItemTitle), " ", "&nbsp;"), "-", "&#8209;") & "<span class=""btnright_dormant"" id=""item" & intColumn + intColumns & """></span></td></tr>"
                 Next
 
@@ -1590,7 +1590,7 @@ Public Class collection
 
         Dim dblRowcount As Double
         Dim intCollectionItems, intMaxRestriction, intRowcount As Integer
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim dbrTemp As OleDbDataReader
 
@@ -1621,7 +1621,7 @@ Public Class collection
         ' Open connection
         sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
         sqlConnection.Open()
-        createScmFromDb = sqlConnection.CreateCommand
+        sqlCommand = sqlConnection.CreateCommand
 
         ' Must match the filter GetCollectionItems builds, or the row count and the rows read
         ' drift apart.
@@ -1637,53 +1637,53 @@ Public Class collection
             Case "Titles"
                 Select Case strFilterType
                     Case "Actor"
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblActors, tblTitleActor, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblActors.intId = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblActors, tblTitleActor, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblActors.intId = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Director"
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intDirector = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intDirector = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Genre"
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblGenres, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblTitles.intGenre = tblGenres.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblGenres.intId = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblGenres, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblTitles.intGenre = tblGenres.intId AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblGenres.intId = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Year"
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intProductionYear = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intProductionYear = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Online"
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.bitOnline = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.bitOnline = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "Watched"
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.bitWatched = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.bitWatched = ?" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case "LastAdded"
                         ' The TOP 50 inside the subquery follows the same sort, so which 50 titles
                         ' are included depends on strOrderBy.
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT TOP 50 tblTitles.intID FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ")" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT TOP 50 tblTitles.intID FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ")" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case Else
-                        createScmFromDb.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                 End Select
 
             Case "Actors"
                 Select Case strFilterType
                     Case "Title"
-                        createScmFromDb.CommandText = "SELECT tblActors.intID, tblActors.nvcName, tblActors.nvcImage, tblActors.intImageWidth, tblActors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = ? AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ")  ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
-                        createScmFromDb.Parameters.AddWithValue("@FilterValue", strFilterValue)
+                        sqlCommand.CommandText = "SELECT tblActors.intID, tblActors.nvcName, tblActors.nvcImage, tblActors.intImageWidth, tblActors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = ? AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ")  ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.Parameters.AddWithValue("@FilterValue", strFilterValue)
                     Case Else
-                        createScmFromDb.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblActors WHERE (SELECT Count(intTitle) FROM tblTitleActor WHERE intActor = tblActors.IntId) >= 2 AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        sqlCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblActors WHERE (SELECT Count(intTitle) FROM tblTitleActor WHERE intActor = tblActors.IntId) >= 2 AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlyOnline & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                 End Select
 
             Case "Directors"
-                createScmFromDb.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblDirectors WHERE tblDirectors.nvcName <> '' AND tblDirectors.intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                sqlCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblDirectors WHERE tblDirectors.nvcName <> '' AND tblDirectors.intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlyOnline & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
 
             Case "Genres"
-                createScmFromDb.CommandText = "SELECT DISTINCT tblGenres.intId, tblGenres.nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblGenres, tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intGenre = tblGenres.intId" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                sqlCommand.CommandText = "SELECT DISTINCT tblGenres.intId, tblGenres.nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblGenres, tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intGenre = tblGenres.intId" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
 
             Case "Years"
-                createScmFromDb.CommandText = "SELECT DISTINCT intProductionYear As intID, intProductionYear As nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                sqlCommand.CommandText = "SELECT DISTINCT intProductionYear As intID, intProductionYear As nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlyOnline & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
 
         End Select
 
         ' Open databse pointer
-        dbrTemp = createScmFromDb.ExecuteReader()
+        dbrTemp = sqlCommand.ExecuteReader()
 
         ' Initialize item table string
         If strViewMode = "Genres" Then
@@ -1697,7 +1697,7 @@ Public Class collection
 
             Dim intRow As Integer
             Dim intNavLeft, intNavRight, intNavUp, intNavDown, intItemId As Integer
-            Dim strNavLeft, strItemTitle As String
+            Dim strNavArray, strItemTitle As String
             ' Start with first query result
             For intRow = 1 To intCollectionItems
 
@@ -1740,10 +1740,10 @@ Public Class collection
 
                 ' Add navigation to item
                 'Left Right Up Down FocusClass() BlurClass() DormantClass() FocusMaskClass() BlurMaskClass() FocusAction() ItemTitle() ItemAlign() mouseOverAction Onlcick(itemid,title)
-                strNavLeft = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openGenre(" & intItemId & ",\'" & EscapeJavaScript(strItemTitle) & "\')','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
+                strNavArray = "new Array(" & intNavLeft & "," & intNavRight & "," & intNavUp & "," & intNavDown & ",'btnright_focus','btnright_nofocus','btnright_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openGenre(" & intItemId & ",\'" & EscapeJavaScript(strItemTitle) & "\')','" & EscapeJavaScript(strItemTitle) & "','',0,0,'')"
 
                 ' Add item to the list
-                strItems = strItems & strNavLeft & "|"
+                strItems = strItems & strNavArray & "|"
 
                 ' Add item to item table in html
                 strFocusTableHtml = strFocusTableHtml & "<tr><td class=""btnText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'btnright_pressed')"" onmouseup=""btnHiLite(this.children(0),'btnright_focus')"" onclick=""DoNavigation()"">" & Net.WebUtility.HtmlEncode(strItemTitle) & "<span class=""btnright_dormant"" id=""item" & intRow + intOrdinaryItems & """></span></td></tr>"
@@ -1937,7 +1937,7 @@ Public Class collection
                         ' Get production year
                         intItemYear = dbrTemp.GetInt32(9)
 
-                        ' Get cert id
+                        ' Get certification name
                         strItemCertificationName = ""
                         ' The certification name is escaped here. Title and tagline are escaped
                         ' when the navigation array is built.
@@ -2063,22 +2063,22 @@ Public Class collection
     ''' </summary>
     Public Sub LoadActor(ByVal intActor As Integer)
 
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim dbrTemp As OleDbDataReader
 
         ' Open connection
         sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
         sqlConnection.Open()
-        createScmFromDb = sqlConnection.CreateCommand
+        sqlCommand = sqlConnection.CreateCommand
 
         ' Open database
-        createScmFromDb.CommandText = "SELECT nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography FROM tblActors WHERE intId = " & intActor & ";"
+        sqlCommand.CommandText = "SELECT nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography FROM tblActors WHERE intId = " & intActor & ";"
 
         ' Open databse pointer
-        dbrTemp = createScmFromDb.ExecuteReader()
+        dbrTemp = sqlCommand.ExecuteReader()
 
-        ' Read until EOF
+        ' Read the first row
         dbrTemp.Read()
 
         If Not dbrTemp.IsDBNull(0) Then strActorName = dbrTemp.GetString(0) Else strActorName = ""
@@ -2115,22 +2115,22 @@ Public Class collection
     ''' </summary>
     Public Sub LoadDirector(ByVal intDirector As Integer)
 
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim dbrTemp As OleDbDataReader
 
         ' Open connection
         sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
         sqlConnection.Open()
-        createScmFromDb = sqlConnection.CreateCommand
+        sqlCommand = sqlConnection.CreateCommand
 
         ' Open database
-        createScmFromDb.CommandText = "SELECT nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography FROM tblDirectors WHERE intId = " & intDirector & ";"
+        sqlCommand.CommandText = "SELECT nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography FROM tblDirectors WHERE intId = " & intDirector & ";"
 
         ' Open databse pointer
-        dbrTemp = createScmFromDb.ExecuteReader()
+        dbrTemp = sqlCommand.ExecuteReader()
 
-        ' Read until EOF
+        ' Read the first row
         dbrTemp.Read()
 
         If Not dbrTemp.IsDBNull(0) Then strDirectorName = dbrTemp.GetString(0) Else strDirectorName = ""
@@ -2166,22 +2166,22 @@ Public Class collection
     ''' </summary>
     Public Sub LoadTitle(ByVal intTitle As Integer)
 
-        Dim createScmFromDb As OleDb.OleDbCommand
+        Dim sqlCommand As OleDb.OleDbCommand
         Dim sqlConnection As OleDbConnection
         Dim dbrTemp As OleDbDataReader
 
         ' Open connection
         sqlConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "mymovies.mdb;")
         sqlConnection.Open()
-        createScmFromDb = sqlConnection.CreateCommand
+        sqlCommand = sqlConnection.CreateCommand
 
         ' Open database
-        createScmFromDb.CommandText = "SELECT tblTitles.nvcLocalTitle, tblTitles.nvcOriginalTitle, tblTitles.ntxDescription, tblTitles.nvcDirector, tblTitles.intProductionYear, tblTitles.datDVDRelease, tblTitles.intRating, tblTitles.intRuntime, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblGenres.nvcName, tblTitles.intOfflineNumber, tblTitles.nvcFolder, tblTitles.nvcTagLine, tblTitles.bitWatched, tblTitles.nvcTrailerUrl, tblCertifications.nvcName, tblTitles.nvcCertificationCause, tblGenres.intId FROM tblTitles, tblGenres, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblGenres.intId = tblTitles.intGenre AND tblTitles.intId = " & intTitle & ";"
+        sqlCommand.CommandText = "SELECT tblTitles.nvcLocalTitle, tblTitles.nvcOriginalTitle, tblTitles.ntxDescription, tblTitles.nvcDirector, tblTitles.intProductionYear, tblTitles.datDVDRelease, tblTitles.intRating, tblTitles.intRuntime, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblGenres.nvcName, tblTitles.intOfflineNumber, tblTitles.nvcFolder, tblTitles.nvcTagLine, tblTitles.bitWatched, tblTitles.nvcTrailerUrl, tblCertifications.nvcName, tblTitles.nvcCertificationCause, tblGenres.intId FROM tblTitles, tblGenres, tblCertifications WHERE tblTitles.intCertification = tblCertifications.intId AND tblGenres.intId = tblTitles.intGenre AND tblTitles.intId = " & intTitle & ";"
 
         ' Open databse pointer
-        dbrTemp = createScmFromDb.ExecuteReader()
+        dbrTemp = sqlCommand.ExecuteReader()
 
-        ' Read until EOF
+        ' Read the first row
         dbrTemp.Read()
 
         If Not dbrTemp.IsDBNull(0) Then strItemTitle = dbrTemp.GetString(0) Else strItemTitle = ""
@@ -2193,7 +2193,7 @@ Public Class collection
 
         ' The date is turned into text using the current culture's short date pattern. A
         ' time-of-day part is added only when it is not midnight.
-        If Not dbrTemp.IsDBNull(5) Then strItemDVDRelease = CDate(dbrTemp.GetDateTime(5)) Else strItemDVDRelease = ""
+        If Not dbrTemp.IsDBNull(5) Then strItemDVDRelease = dbrTemp.GetDateTime(5) Else strItemDVDRelease = ""
 
         intItemRating = dbrTemp.GetInt32(6)
         intItemRuntime = dbrTemp.GetInt32(7)
