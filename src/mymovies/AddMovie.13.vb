@@ -24,21 +24,21 @@ Partial Public Class AddMovie
             Dim wcCover As New WebClient
             Dim sPage As String = ""
             Dim sCoverUrl As String = ""
-            Dim sImdbUrl As String = ""
+            Dim sGalleryUrl As String = ""
 
             Try
-                sImdbUrl = Extract(txtUrl.Text, "http://www.allocine.fr/film/fichefilm_gen_cfilm=", ".html", False)
-                sImdbUrl = "http://www.allocine.fr/film/galerie_gen_cfilm=" & sImdbUrl & "&filtre=&page=1.html"
+                sGalleryUrl = Extract(txtUrl.Text, "http://www.allocine.fr/film/fichefilm_gen_cfilm=", ".html", False)
+                sGalleryUrl = "http://www.allocine.fr/film/galerie_gen_cfilm=" & sGalleryUrl & "&filtre=&page=1.html"
                 ' If this first download fails, it is retried once after one second, with the
                 ' status label updated first.
-                Dim aPage() As Byte = wcCover.DownloadData(sImdbUrl)
+                Dim aPage() As Byte = wcCover.DownloadData(sGalleryUrl)
                 sPage = Encoding.Default.GetString(aPage)
             Catch exp0 As Exception
                 Try
                     lblStatus.Text = Replace(LocalizationString(10144), "%1", txtUrl.Text)
                     Application.DoEvents()
                     Threading.Thread.Sleep(1000)
-                    Dim aPage() As Byte = wcCover.DownloadData(sImdbUrl)
+                    Dim aPage() As Byte = wcCover.DownloadData(sGalleryUrl)
                     sPage = Encoding.Default.GetString(aPage)
                 Catch exp1 As Exception
 
@@ -152,7 +152,7 @@ Partial Public Class AddMovie
 
     Private Sub txtSearch_KeyPressed(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles txtSearch.KeyPress
         ' Enter runs the search with a null sender and null args.
-        If (e.KeyChar = Microsoft.VisualBasic.ChrW(13)) Then
+        If (e.KeyChar = ControlChars.Cr) Then
             btnSearch_Click(Nothing, Nothing)
         End If
     End Sub

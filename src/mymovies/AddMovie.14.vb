@@ -10,7 +10,6 @@ Namespace mymovies
 Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
 
-#Region "Declarations"
     ''' <summary>
     ''' Reports each multiple of 25 titles passed since the stored milestone, then stores the new
     ''' milestone. For example, with 25 stored and 80 titles, requests go out for 50 and 75 and 75
@@ -79,7 +78,6 @@ Partial Public Class AddMovie
         objConnection.Close()
 
     End Sub
-#End Region
 
     Private Sub cmbLanguage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbLanguage.SelectedIndexChanged
         ' Only the exact "Français" entry disables cover import. Every other choice enables it

@@ -17,9 +17,9 @@ Partial Public Class AddMovie
 
             Dim Count As Integer
             Dim i As Integer
-            Dim j As Integer
+            Dim intProductionYear As Integer
             Dim k As Integer
-            Dim tmp As Integer
+            Dim intCastPos As Integer
 
             ' All actor collections are cleared together so they start empty and aligned for this
             ' movie.
@@ -81,16 +81,16 @@ Partial Public Class AddMovie
                     Dim strTmpOriginalTitle As String = strTmpLocalTitle
 
                     'IMDB Production Year
-                    j = "0000"
+                    intProductionYear = "0000"
                     If i > 0 Then
                         Dim strYear As String = Mid(WebContent, i, k - i)
                         Try
-                            ' j is an Integer, so assigning the string converts it, and
+                            ' intProductionYear is an Integer, so assigning the string converts it, and
                             ' non-numeric text throws. The fallback "0000" converts to 0, so the
                             ' year field then shows "0".
-                            j = strYear
+                            intProductionYear = strYear
                         Catch ex As Exception
-                            j = "0000"
+                            intProductionYear = "0000"
                         End Try
                     End If
 
@@ -106,7 +106,7 @@ Partial Public Class AddMovie
                     End If
 
                     'retrieve the Rating
-                    Dim DblRating As String = "0"
+                    Dim strRating As String = "0"
                     If InStr(WebContent, "User Rating:") > 0 Then
                         ' The rating is the text between the "<b>" after "User Rating:" and the
                         ' next "/". "7.8/10" gives "7.8".
@@ -114,11 +114,11 @@ Partial Public Class AddMovie
                         If i > 0 Then k = InStr(i, WebContent, "/") Else k = 0
                         'calculate the rating for the new movie
                         If i > 0 Then
-                            DblRating = Mid(WebContent, i, k - i)
+                            strRating = Mid(WebContent, i, k - i)
                             ' The decimal point is swapped for the current culture's separator so
                             ' CDbl can parse it where the separator is a comma, e.g. "7.8" becomes
                             ' "7,8".
-                            DblRating = Replace(DblRating, ".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+                            strRating = Replace(strRating, ".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
                         End If
                     End If
 
@@ -127,7 +127,7 @@ Partial Public Class AddMovie
                     Try
                         ' CInt rounds half to even, so 7.8 gives 8, 7.5 gives 8 and 6.5 gives 6. A
                         ' rating that cannot be parsed gives -1. A page without a rating gives 0.
-                        IntRating = CInt(CDbl(DblRating))
+                        IntRating = CInt(CDbl(strRating))
                     Catch ex As Exception
                         IntRating = -1
                     End Try
@@ -173,23 +173,23 @@ Partial Public Class AddMovie
                             'which can contain text between the last digit and min
                             'e. g. Runtime:     82(Director's cut)min
                             'e. g. Runtime:     82(Director's cut) min
-                            Dim IsDigit As Boolean
-                            Dim Temp As Integer
+                            Dim bDone As Boolean
+                            Dim intOffset As Integer
                             Dim strTmpRuntime As String = ""
                             'search backwards for the first digit
-                            IsDigit = False
-                            Temp = 1
+                            bDone = False
+                            intOffset = 1
                             ' The scan walks backwards from k - 1, skipping non-digits up to the
                             ' first digit, then prepending digits until it hits a non-digit, for at
                             ' most 99 characters. For "82 min", k lands on the space and the scan
                             ' collects "2" and then "8", giving "82".
-                            While IsDigit = False And Temp < 100
-                                If IsNumeric(Mid(WebContent, k - Temp, 1)) Then
-                                    strTmpRuntime = Mid(WebContent, k - Temp, 1) & strTmpRuntime
+                            While bDone = False And intOffset < 100
+                                If IsNumeric(Mid(WebContent, k - intOffset, 1)) Then
+                                    strTmpRuntime = Mid(WebContent, k - intOffset, 1) & strTmpRuntime
                                 ElseIf strTmpRuntime <> "" Then
-                                    IsDigit = True
+                                    bDone = True
                                 End If
-                                Temp = Temp + 1
+                                intOffset = intOffset + 1
                             End While
 
                             ' IsNumeric is False for an empty string, so a scan that found no
@@ -251,7 +251,7 @@ Partial Public Class AddMovie
 
                     'Load Traileraddress from XML Url
                     Dim strTmpTrailerUrl As String = ""
-                    Dim strTmpVideoDetectiveXMLURL As String = ""
+                    Dim strTmpTrailersPage As String = ""
 
                     'use url if it is from video detective
                     Try
@@ -262,21 +262,21 @@ Partial Public Class AddMovie
                         lblStatus.Text = Me.LocalizationString(10063)
                         System.Windows.Forms.Application.DoEvents()
 
-                        strTmpVideoDetectiveXMLURL = System.Text.Encoding.Default.GetString(ContentByte)
+                        strTmpTrailersPage = System.Text.Encoding.Default.GetString(ContentByte)
 
                     Catch ex As Exception
 
                     End Try
 
 
-                    If strTmpVideoDetectiveXMLURL <> "" Then
-                        If InStr(strTmpVideoDetectiveXMLURL, "http://videodetective.com/home.asp?PublishedID=") > 0 Then
-                            i = InStr(strTmpVideoDetectiveXMLURL, "http://videodetective.com/home.asp?PublishedID=")
+                    If strTmpTrailersPage <> "" Then
+                        If InStr(strTmpTrailersPage, "http://videodetective.com/home.asp?PublishedID=") > 0 Then
+                            i = InStr(strTmpTrailersPage, "http://videodetective.com/home.asp?PublishedID=")
                             ' The URL runs from the marker to the next double quote, Chr(34).
-                            If i > 0 Then k = InStr(i, strTmpVideoDetectiveXMLURL, Chr(34)) Else k = 0
+                            If i > 0 Then k = InStr(i, strTmpTrailersPage, ControlChars.Quote) Else k = 0
                             If i > 0 Then
                                 'Bingo we got the url
-                                Dim strTmpVDUrl As String = Mid(strTmpVideoDetectiveXMLURL, i, k - i)
+                                Dim strTmpVDUrl As String = Mid(strTmpTrailersPage, i, k - i)
 
                                 'From that Uurl we now have to get the Id
                                 i = InStr(strTmpVDUrl, "=") + 1
@@ -288,10 +288,10 @@ Partial Public Class AddMovie
                                     End If
                                     ' A non-numeric ID throws here. The outer handler then ends
                                     ' the whole fill with an error message.
-                                    Dim longVDID As Integer = CInt(Mid(strTmpVDUrl, i, k - i))
+                                    Dim intVDID As Integer = CInt(Mid(strTmpVDUrl, i, k - i))
 
                                     'Now we got the ID we have to call a special script from VD which gives us the XML url
-                                    Dim strVDScriptURL As String = "http://www.videodetective.net/videoad/adredir.asp?publishedid=" & longVDID
+                                    Dim strVDScriptURL As String = "http://www.videodetective.net/videoad/adredir.asp?publishedid=" & intVDID
 
                                     'Get XML Url
                                     Dim strTmpVDScriptXML As String = ""
@@ -308,7 +308,7 @@ Partial Public Class AddMovie
                                         'Now the url for the XML File must be extracted
                                         If InStr(strTmpVDScriptXML, "<REF HREF=""http://") > 0 Then
                                             i = InStr(strTmpVDScriptXML, "<REF HREF=""http://") + 11
-                                            If i > 0 Then k = InStr(i, strTmpVDScriptXML, Chr(34)) Else k = 0
+                                            If i > 0 Then k = InStr(i, strTmpVDScriptXML, ControlChars.Quote) Else k = 0
                                             If i > 0 Then
                                                 strTmpTrailerUrl = Mid(strTmpVDScriptXML, i, k - i)
                                             Else
@@ -407,20 +407,20 @@ Partial Public Class AddMovie
                     ' The cast section starts at the first heading found, checked in this order
                     ' and ignoring case. A page without any of them has no cast to read.
                     If InStr(LCase(WebContent), "cast overview") > 0 Then
-                        tmp = InStr(LCase(WebContent), "cast overview")
+                        intCastPos = InStr(LCase(WebContent), "cast overview")
                     ElseIf InStr(LCase(WebContent), "credited cast") > 0 Then
-                        tmp = InStr(LCase(WebContent), "credited cast")
+                        intCastPos = InStr(LCase(WebContent), "credited cast")
                     ElseIf InStr(LCase(WebContent), "cast:") > 0 Then
-                        tmp = InStr(LCase(WebContent), "cast:")
+                        intCastPos = InStr(LCase(WebContent), "cast:")
                     Else
-                        tmp = 0
+                        intCastPos = 0
                         blnNotFound = True
                     End If
 
                     ' The cast loop stops at the "(more)" link or after 100 passes, whichever
                     ' comes first.
                     While blnNotFound = False And Count < 100
-                        i = InStr(InStr(tmp, WebContent, "<a href=") + 1, WebContent, ">") + 1
+                        i = InStr(InStr(intCastPos, WebContent, "<a href=") + 1, WebContent, ">") + 1
                         If i > 0 Then k = InStr(i, WebContent, "<") Else k = 0
                         If i > 0 Then
                             Dim strTmpActor As String = Mid(WebContent, i, k - i)
@@ -429,7 +429,7 @@ Partial Public Class AddMovie
                             strTmpActor = StripeString(strTmpActor)
 
                             'Calculate the url of the actor profile page 
-                            i = InStr(tmp, WebContent, "<a href=") + 9
+                            i = InStr(intCastPos, WebContent, "<a href=") + 9
                             If i > 0 Then k = InStr(i, WebContent, ">") - 2 Else k = 0
 
                             If i > 0 Then
@@ -524,7 +524,7 @@ Partial Public Class AddMovie
                         End If
                         ' The next pass searches from the last end position found, so each pass
                         ' reads the link after the one just handled.
-                        tmp = k
+                        intCastPos = k
                         Count = Count + 1
                     End While
 
@@ -533,7 +533,7 @@ Partial Public Class AddMovie
                     ' hold the actors read so far.
                     txtLocalTitle.Text = StripeString(strTmpLocalTitle)
                     txtOriginalTitle.Text = StripeString(strTmpOriginalTitle)
-                    txtProductionYear.Text = CStr(j)
+                    txtProductionYear.Text = CStr(intProductionYear)
                     txtDVDRelease.Text = StripeString(strTmpDVDRelease)
                     txtGenre.Text = StripeString(strTmpGenre)
                     txtRating.Text = CStr(IntRating)

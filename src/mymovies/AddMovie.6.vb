@@ -9,7 +9,7 @@ Partial Public Class AddMovie
     ''' after another.
     ''' </summary>
     Private Sub LoadDataDK()
-        Dim intCount, intListCount As Integer
+        Dim intRuntime, intListCount As Integer
 
         ' aryMovieIds is indexed in step with lstResults, so the selected index picks the id to
         ' download.
@@ -53,7 +53,7 @@ Partial Public Class AddMovie
             ' changing its offset too. For example, +3 skips "<b>".
             If strResults <> "" Then
                 Dim intTitleStart, intTitleEnd As Integer
-                Dim intYearStart, intYearEnd As Integer
+                Dim intProductionYear As Integer
                 Dim intRatingStart, intRatingEnd As Integer
                 Dim strTitle, strOrigTitle, strDescription, strYear, strDVDRelease, strGenre, strRating, strRuntime, strDirector, strMPAARating, strMPAARatingCause, strTrailerUrl As String
                 Dim strImdbUrl As String
@@ -76,9 +76,9 @@ Partial Public Class AddMovie
                 ' A year that is not a whole number becomes 0, which is what the year box then
                 ' shows.
                 Try
-                    intYearStart = CType(strYear, Integer)
+                    intProductionYear = CType(strYear, Integer)
                 Catch excError As Exception
-                    intYearStart = CType("0000", Integer)
+                    intProductionYear = CType("0000", Integer)
                 End Try
 
                 'Get Release Year
@@ -171,9 +171,8 @@ Partial Public Class AddMovie
                     strDescription = Mid(strDescription, 1, InStrRev(strDescription, "<br/>", InStr(strDescription, ":<br/>")) - 1)
                 End If
 
-                ' These defaults stand whenever the film page cannot be fetched. intCount holds
-                ' the runtime in minutes.
-                intCount = 0
+                ' These defaults stand whenever the film page cannot be fetched.
+                intRuntime = 0
                 strDirector = ""
                 strTrailerUrl = ""
                 strMPAARating = "Unrated"
@@ -227,7 +226,7 @@ Partial Public Class AddMovie
                         End While
 
                         If IsNumeric(strRuntimeTemp) Then
-                            intCount = CType(strRuntimeTemp, Integer)
+                            intRuntime = CType(strRuntimeTemp, Integer)
                         End If
 
                         'Get Parental Guidance
@@ -274,46 +273,46 @@ Partial Public Class AddMovie
                             strImdbUrl = "http://www.imdb.com/title/tt" & Format(intImdbId, "0000000")
                         End If
 
-                        Dim strMoviePage3 As String
+                        Dim strTrailersPage As String
 
-                        strMoviePage3 = ""
+                        strTrailersPage = ""
                         Try
                             baData = wcResult.DownloadData(strImdbUrl & "/trailers")
 
                             lblStatus.Text = LocalizationString(10063)
                             Application.DoEvents()
 
-                            strMoviePage3 = System.Text.Encoding.Default.GetString(baData)
+                            strTrailersPage = System.Text.Encoding.Default.GetString(baData)
                         Catch excError As Exception
                         End Try
 
-                        If strMoviePage3 <> "" Then
+                        If strTrailersPage <> "" Then
                             ' The published id sits after the first "=". It ends at an "&" if one
                             ' is present, otherwise at the end of the link.
-                            If InStr(strMoviePage3, "http://videodetective.com/home.asp?PublishedID=") > 0 Then
-                                Dim intEndPos, iPublicID As Integer
-                                Dim strEndSubstring, strVideoPublicID, strTrailerPage As String
+                            If InStr(strTrailersPage, "http://videodetective.com/home.asp?PublishedID=") > 0 Then
+                                Dim intVDUrlStart, iPublicID As Integer
+                                Dim strVDUrl, strVDScriptUrl, strTrailerPage As String
 
-                                intEndPos = InStr(strMoviePage3, "http://videodetective.com/home.asp?PublishedID=")
-                                intTitleEnd = InStr(intEndPos, strMoviePage3, """")
-                                strEndSubstring = Mid(strMoviePage3, intEndPos, intTitleEnd - intEndPos)
-                                intTitleStart = InStr(strEndSubstring, "=") + 1
+                                intVDUrlStart = InStr(strTrailersPage, "http://videodetective.com/home.asp?PublishedID=")
+                                intTitleEnd = InStr(intVDUrlStart, strTrailersPage, """")
+                                strVDUrl = Mid(strTrailersPage, intVDUrlStart, intTitleEnd - intVDUrlStart)
+                                intTitleStart = InStr(strVDUrl, "=") + 1
 
-                                If InStr(intTitleStart, strEndSubstring, "&") <> 0 Then
-                                    intTitleEnd = InStr(intTitleStart, strEndSubstring, "&")
+                                If InStr(intTitleStart, strVDUrl, "&") <> 0 Then
+                                    intTitleEnd = InStr(intTitleStart, strVDUrl, "&")
                                 Else
                                     ' Len + 1 makes the Mid length reach the last character.
-                                    intTitleEnd = Len(strEndSubstring) + 1
+                                    intTitleEnd = Len(strVDUrl) + 1
                                 End If
-                                iPublicID = CType(Mid(strEndSubstring, intTitleStart, intTitleEnd - intTitleStart), Integer)
+                                iPublicID = CType(Mid(strVDUrl, intTitleStart, intTitleEnd - intTitleStart), Integer)
 
-                                strVideoPublicID = "http://www.videodetective.net/videoad/adredir.asp?publishedid=" & CType(iPublicID, String)
+                                strVDScriptUrl = "http://www.videodetective.net/videoad/adredir.asp?publishedid=" & CType(iPublicID, String)
 
                                 strTrailerPage = ""
                                 Try
                                     Dim baTrailerPage As Byte()
 
-                                    baTrailerPage = wcResult.DownloadData(strVideoPublicID)
+                                    baTrailerPage = wcResult.DownloadData(strVDScriptUrl)
 
                                     strTrailerPage = System.Text.Encoding.Default.GetString(baTrailerPage)
                                 Catch excError As Exception
@@ -348,15 +347,15 @@ Partial Public Class AddMovie
                             lblStatus.Text = Replace(LocalizationString(10141), "%1", strDirector)
                             Application.DoEvents()
 
-                            Dim strMoviePage2 As String
+                            Dim strDirectorPage As String
 
-                            strMoviePage2 = ""
+                            strDirectorPage = ""
                             ' The biography download is retried once, with a different status
                             ' message, before it is given up.
                             Try
                                 baData = wcResult.DownloadData(strDirectorUrl & "/bio")
 
-                                strMoviePage2 = System.Text.Encoding.Default.GetString(baData)
+                                strDirectorPage = System.Text.Encoding.Default.GetString(baData)
                             Catch excError As Exception
                                 Try
                                     lblStatus.Text = Replace(LocalizationString(10142), "%1", strDirector)
@@ -364,31 +363,31 @@ Partial Public Class AddMovie
 
                                     baData = wcResult.DownloadData(strDirectorUrl & "/bio")
 
-                                    strMoviePage2 = System.Text.Encoding.Default.GetString(baData)
+                                    strDirectorPage = System.Text.Encoding.Default.GetString(baData)
                                 Catch excError2 As Exception
                                 End Try
                             End Try
 
-                            If strMoviePage2 <> "" Then
+                            If strDirectorPage <> "" Then
                                 Dim strDirectorBio As String
                                 Dim iDirectorBioStart, iDirectorBioEnd As Integer
 
                                 strDirectorBio = ""
 
-                                If InStr(strMoviePage2, "Mini biography") <> 0 Then
-                                    If InStr(InStr(strMoviePage2, "Mini biography"), strMoviePage2, "<p class=""biopar"">") <> 0 Then
+                                If InStr(strDirectorPage, "Mini biography") <> 0 Then
+                                    If InStr(InStr(strDirectorPage, "Mini biography"), strDirectorPage, "<p class=""biopar"">") <> 0 Then
                                         ' +18 is the length of `<p class="biopar">`. The biography
                                         ' runs to the next "<hr", paragraph ends become line
                                         ' breaks, and HTML entities are decoded.
-                                        iDirectorBioStart = InStr(InStr(strMoviePage2, "Mini biography"), strMoviePage2, "<p class=""biopar"">") + 18
+                                        iDirectorBioStart = InStr(InStr(strDirectorPage, "Mini biography"), strDirectorPage, "<p class=""biopar"">") + 18
                                         If iDirectorBioStart > 0 Then
-                                            iDirectorBioEnd = InStr(iDirectorBioStart, strMoviePage2, "<hr")
+                                            iDirectorBioEnd = InStr(iDirectorBioStart, strDirectorPage, "<hr")
                                         Else
                                             iDirectorBioEnd = 0
                                         End If
 
                                         If iDirectorBioStart > 0 Then
-                                            strDirectorBio = Mid(strMoviePage2, iDirectorBioStart, iDirectorBioEnd - iDirectorBioStart)
+                                            strDirectorBio = Mid(strDirectorPage, iDirectorBioStart, iDirectorBioEnd - iDirectorBioStart)
                                             strDirectorBio = Replace(strDirectorBio, "<p class=""biopar"">", "")
                                             strDirectorBio = Replace(strDirectorBio, "</p>", vbCrLf)
                                             strDirectorBio = System.Web.HttpUtility.HtmlDecode(strDirectorBio)
@@ -431,7 +430,7 @@ Partial Public Class AddMovie
                             intTitleEnd = InStr(intTitleStart, strMoviePage, "<")
 
                             Dim strActor, strActorUrl As String
-                            Dim strActorBio As String
+                            Dim strActorPage As String
 
                             strActor = Mid(strMoviePage, intTitleStart, intTitleEnd - intTitleStart)
                             strActor = StripeString(strActor)
@@ -475,13 +474,13 @@ Partial Public Class AddMovie
                                 lblStatus.Text = Replace(LocalizationString(10143), "%1", strActor)
                                 Application.DoEvents()
 
-                                strActorBio = ""
+                                strActorPage = ""
 
                                 ' The actor biography gets one retry, as the director's does.
                                 Try
                                     baData = wcResult.DownloadData("http://www.imdb.com" & strActorUrl & "/bio")
 
-                                    strActorBio = System.Text.Encoding.Default.GetString(baData)
+                                    strActorPage = System.Text.Encoding.Default.GetString(baData)
                                 Catch excError As Exception
                                     Try
                                         lblStatus.Text = Replace(LocalizationString(10144), "%1", strActor)
@@ -489,29 +488,29 @@ Partial Public Class AddMovie
 
                                         baData = wcResult.DownloadData("http://www.imdb.com" & strActorUrl & "/bio")
 
-                                        strActorBio = System.Text.Encoding.Default.GetString(baData)
+                                        strActorPage = System.Text.Encoding.Default.GetString(baData)
                                     Catch excError2 As Exception
 
                                     End Try
                                 End Try
 
-                                If strActorBio <> "" Then
+                                If strActorPage <> "" Then
                                     Dim strActorBioText As String
                                     Dim iActorBioStart, iActorBioEnd As Integer
 
                                     strActorBioText = ""
 
-                                    If InStr(strActorBio, "Mini biography") <> 0 Then
-                                        If InStr(InStr(strActorBio, "Mini biography"), strActorBio, "<p class=""biopar"">") <> 0 Then
-                                            iActorBioStart = InStr(InStr(strActorBio, "Mini biography"), strActorBio, "<p class=""biopar"">") + 18
+                                    If InStr(strActorPage, "Mini biography") <> 0 Then
+                                        If InStr(InStr(strActorPage, "Mini biography"), strActorPage, "<p class=""biopar"">") <> 0 Then
+                                            iActorBioStart = InStr(InStr(strActorPage, "Mini biography"), strActorPage, "<p class=""biopar"">") + 18
                                             If iActorBioStart > 0 Then
-                                                iActorBioEnd = InStr(iActorBioStart, strActorBio, "<hr")
+                                                iActorBioEnd = InStr(iActorBioStart, strActorPage, "<hr")
                                             Else
                                                 iActorBioEnd = 0
                                             End If
 
                                             If iActorBioStart > 0 Then
-                                                strActorBioText = Mid(strActorBio, iActorBioStart, iActorBioEnd - iActorBioStart)
+                                                strActorBioText = Mid(strActorPage, iActorBioStart, iActorBioEnd - iActorBioStart)
                                                 strActorBioText = Replace(strActorBioText, "<p class=""biopar"">", "")
                                                 strActorBioText = Replace(strActorBioText, "</p>", vbCrLf)
                                                 strActorBioText = System.Web.HttpUtility.HtmlDecode(strActorBioText)
@@ -542,13 +541,13 @@ Partial Public Class AddMovie
                 txtOriginalTitle.Text = StripeString(strOrigTitle)
                 ' Numeric results are assigned to Text by implicit conversion, so the year, rating
                 ' and runtime boxes can show 0 or -1.
-                txtProductionYear.Text = intYearStart
+                txtProductionYear.Text = intProductionYear
                 txtDVDRelease.Text = StripeString(strDVDRelease)
                 txtGenre.Text = StripeString(strGenre)
                 txtRating.Text = intRatingStart
                 txtUrl.Text = StripeString(strImdbUrl)
                 txtTrailerUrl.Text = StripeString(strTrailerUrl)
-                txtRuntime.Text = intCount
+                txtRuntime.Text = intRuntime
                 txtDescription.Text = StripeMultilineString(strDescription)
                 txtTagLine.Text = ""
                 txtDirector.Text = StripeString(strDirector)

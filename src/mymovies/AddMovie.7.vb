@@ -135,8 +135,7 @@ Partial Public Class AddMovie
                         idx2 = InStr(remainder_string, "min")
                         If idx2 > 0 Then
                             ' Easy way out, use studio's approach and just pull minutes
-                            Dim nummins As Object = Microsoft.VisualBasic.Left(remainder_string, idx2 - 1) ' Grab the minutes
-                            intRuntime += CInt(nummins)
+                            intRuntime += CInt(Microsoft.VisualBasic.Left(remainder_string, idx2 - 1)) ' Grab the minutes
                         End If
                     End If
 
@@ -201,46 +200,46 @@ Partial Public Class AddMovie
                     End If
 
                     ' Next actors
-                    Dim strActorUrl As String = Extract(strPageData, "<h4>Avec ", "</h4>")
-                    If (strActorUrl <> "") Then
+                    Dim strActor As String = Extract(strPageData, "<h4>Avec ", "</h4>")
+                    If (strActor <> "") Then
                         ' Names are split on ", ". Each part adds one entry to the list box and to
                         ' each of the three arrays.
-                        Dim aryActorNames As Object = Split(strActorUrl, ", ")
+                        Dim aryActorNames As Object = Split(strActor, ", ")
                         For idx1 = 0 To UBound(aryActorNames)
                             ' Add to list
                             Me.lstActors.Items.Add(Vire_balise(aryActorNames(idx1)))
-                            strActorUrl = aryActorNames(idx1)
+                            strActor = aryActorNames(idx1)
 
-                            Dim actorname As String = Extract(strActorUrl, "href=""", """")
-                            ' From here on, strActorUrl holds the plain name shown in the status
-                            ' text. actorname holds the profile URL.
-                            strActorUrl = Vire_balise(aryActorNames(idx1))
+                            Dim strActorProfileUrl As String = Extract(strActor, "href=""", """")
+                            ' From here on, strActor holds the plain name shown in the status
+                            ' text. strActorProfileUrl holds the profile URL.
+                            strActor = Vire_balise(aryActorNames(idx1))
 
                             ' With no href in the entry, the URL is just the site root.
-                            actorname = "http://www.allocine.fr" & actorname
+                            strActorProfileUrl = "http://www.allocine.fr" & strActorProfileUrl
 
                             ' Add to array that contains url
-                            aryActorUrls.Add(actorname)
+                            aryActorUrls.Add(strActorProfileUrl)
 
                             ' Add empty space into the charcters array to be filled later
                             aryActorCharacters.Add("")
 
                             ' Downloading actor profile...: 
-                            Me.lblStatus.Text = Replace(LocalizationString(10143), "%1", strActorUrl)
+                            Me.lblStatus.Text = Replace(LocalizationString(10143), "%1", strActor)
                             Application.DoEvents()
 
                             ' <b>Biographie</b>
                             Dim strActorData As String = ""
                             Try
-                                Dim myActorWebPage As Byte() = myWebClient.DownloadData(actorname)
+                                Dim myActorWebPage As Byte() = myWebClient.DownloadData(strActorProfileUrl)
                                 strActorData = System.Text.Encoding.Default.GetString(myActorWebPage)
                             Catch e1 As Exception
                                 Try
                                     ' Downloading actor profile...: 
-                                    Me.lblStatus.Text = Replace(LocalizationString(10144), "%1", strActorUrl)
+                                    Me.lblStatus.Text = Replace(LocalizationString(10144), "%1", strActor)
                                     Application.DoEvents()
 
-                                    Dim myActorWebPage As Byte() = myWebClient.DownloadData(actorname)
+                                    Dim myActorWebPage As Byte() = myWebClient.DownloadData(strActorProfileUrl)
                                     strActorData = System.Text.Encoding.Default.GetString(myActorWebPage)
                                 Catch e3 As Exception
                                 End Try
@@ -346,13 +345,13 @@ Partial Public Class AddMovie
         On Error GoTo L0
         extract = ""
         ' Split always returns an array. When StartTag is missing there is one element, so
-        ' iFinish(1) raises an error and the handler returns "".
-        Dim iFinish As Object = Split(TextIN, StartTag)
-        If IsArray(iFinish) Then
-            extract = iFinish(1)
-            iFinish = Split(extract, EndTag)
-            If (IsArray(iFinish)) Then
-                Return iFinish(0)
+        ' aryParts(1) raises an error and the handler returns "".
+        Dim aryParts As Object = Split(TextIN, StartTag)
+        If IsArray(aryParts) Then
+            extract = aryParts(1)
+            aryParts = Split(extract, EndTag)
+            If (IsArray(aryParts)) Then
+                Return aryParts(0)
             Else
                 Return ""
             End If
@@ -370,7 +369,6 @@ L0:
     ''' </summary>
     Public Function Vire_balise(ByVal str As String) As String
         Dim strBefore, strAfter, iTagStart, iTagEnd As Object
-        Dim ResultStr As String
         ' <BR> in any casing becomes CR+LF before the tag loop, which would otherwise delete it.
         str = Replace(str, "<BR>", vbCrLf, , , vbTextCompare)
         Do
@@ -395,8 +393,7 @@ L0:
         str = Replace(str, "&egrave;", "è", , , vbTextCompare)
         str = Replace(str, "&ecirc;", "ê", , , vbTextCompare)
         str = Replace(str, "&quot;", """", , , vbTextCompare)
-        ResultStr = str
-        Return ResultStr
+        Return str
 
     End Function
 

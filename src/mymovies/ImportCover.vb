@@ -132,12 +132,12 @@ Public Class ImportCover
     ''' config file makes Load throw.
     ''' </summary>
     Private Function LocalizationLanguage()
-        Dim nodHivPath As System.Xml.XmlNode
+        Dim nodLanguage As System.Xml.XmlNode
         Dim xmlConfig As New System.Xml.XmlDocument
         xmlConfig.Load(GetInstallPath() & "mymovies.exe.config")
-        nodHivPath = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'Language']")
-        If Not nodHivPath Is Nothing Then
-            Return GetNodeAttribute(nodHivPath, "value", "en")
+        nodLanguage = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'Language']")
+        If Not nodLanguage Is Nothing Then
+            Return GetNodeAttribute(nodLanguage, "value", "en")
         Else
             Return "en"
         End If
@@ -180,19 +180,19 @@ Public Class ImportCover
                 Do While InStr(intOffset, strData, "v=glance&s=dvd") > 0
 
 
-                    Dim intAmazonId As Integer
+                    Dim intStart As Integer
                     Dim strId As String
                     Dim strMovie As String
 
-                    intAmazonId = InStr(intOffset, strData, "/exec/obidos/tg/detail")
+                    intStart = InStr(intOffset, strData, "/exec/obidos/tg/detail")
                     ' A marker with no detail link after it, such as a last one, ends the hits.
-                    If intAmazonId = 0 Then Exit Do
-                    j = InStr(intAmazonId, strData, ">")
-                    strId = Mid(strData, intAmazonId, j - intAmazonId)
+                    If intStart = 0 Then Exit Do
+                    j = InStr(intStart, strData, ">")
+                    strId = Mid(strData, intStart, j - intStart)
 
-                    intAmazonId = InStr(InStr(intOffset, strData, "/exec/obidos/tg/detail"), strData, ">")
-                    j = InStr(intAmazonId, strData, "<")
-                    strMovie = Mid(strData, intAmazonId + 1, j - intAmazonId - 1)
+                    intStart = InStr(InStr(intOffset, strData, "/exec/obidos/tg/detail"), strData, ">")
+                    j = InStr(intStart, strData, "<")
+                    strMovie = Mid(strData, intStart + 1, j - intStart - 1)
 
                     ' Skips link texts that are store actions rather than titles. Each kept path
                     ' is added together with its title so both lists stay aligned.
@@ -238,7 +238,7 @@ Public Class ImportCover
         End Try
 
         If Not strData = "" Then
-            Dim intAmazonId As Integer
+            Dim intStart As Integer
             Dim i As Integer
             If InStr(strData, "see larger picture") <> 0 Then
 
@@ -246,12 +246,12 @@ Public Class ImportCover
                 ' Adding Len("<a href=""") skips past the opening quote. Without that cell, or
                 ' when the picture cannot be downloaded, no cover is found as below.
                 Try
-                    intAmazonId = InStr(InStr(strData, "<table border=0 align=left><tr><td valign=top align=center>"), strData, "<a href=") + Len("<a href=""")
-                    i = InStr(intAmazonId, strData, """>")
+                    intStart = InStr(InStr(strData, "<table border=0 align=left><tr><td valign=top align=center>"), strData, "<a href=") + Len("<a href=""")
+                    i = InStr(intStart, strData, """>")
 
                     lblStatus.Text = LocalizationString(10132)
                     Application.DoEvents()
-                    picCover.Image = Image.FromStream(New IO.MemoryStream(objWebClient.DownloadData(Mid(strData, intAmazonId, i - intAmazonId))))
+                    picCover.Image = Image.FromStream(New IO.MemoryStream(objWebClient.DownloadData(Mid(strData, intStart, i - intStart))))
                     lblStatus.Text = LocalizationString(10133)
                     Application.DoEvents()
                 Catch ex As Exception
