@@ -23,7 +23,7 @@ Partial Public Class AddMovie
         Dim cnMyMovies, rsMyMovies
         Dim strSQL As String
         Dim strDVDRelease
-        Dim objGenre, objDirector, objCertification, objTitle As Integer
+        Dim intGenre, intDirector, intCertification, intTitle As Integer
 
     'Create objects
         cnMyMovies = CreateObject("ADODB.Connection")
@@ -43,9 +43,9 @@ Partial Public Class AddMovie
             strSQL = "SELECT intID FROM tblGenres WHERE nvcName = '" & SecureSQL(txtGenre.Text) & "'"
             rsMyMovies.Close()
             rsMyMovies.Open(strSQL, cnMyMovies)
-            If rsMyMovies.EOF Then objGenre = Nothing Else objGenre = rsMyMovies.Fields("intID").Value
+            If rsMyMovies.EOF Then intGenre = Nothing Else intGenre = rsMyMovies.Fields("intID").Value
         Else
-            objGenre = rsMyMovies.Fields("intID").Value
+            intGenre = rsMyMovies.Fields("intID").Value
         End If
 
     'DVD release date
@@ -78,9 +78,9 @@ Partial Public Class AddMovie
             rsMyMovies.Close()
             rsMyMovies.Open(strSQL, cnMyMovies)
             If rsMyMovies.EOF Then
-                objDirector = Nothing
+                intDirector = Nothing
             Else
-                objDirector = rsMyMovies.Fields("intID").Value
+                intDirector = rsMyMovies.Fields("intID").Value
 
                 If strDirectorUrl <> "" Then
                     'Photo
@@ -90,14 +90,14 @@ Partial Public Class AddMovie
                     Dim objWebpage As New System.Net.WebClient
                     Dim strSource As String = ""
                     Try
-                    'Get image content
-                        Dim bytImage() As Byte
-                        bytImage = objWebpage.DownloadData(strDirectorUrl)
+                    'Get director page
+                        Dim bytPage() As Byte
+                        bytPage = objWebpage.DownloadData(strDirectorUrl)
 
-                    'Save information
+                    'Read page text
                         lblStatus.Text = LocalizationString(10073)
                         Application.DoEvents()
-                        strSource = System.Text.Encoding.Default.GetString(bytImage)
+                        strSource = System.Text.Encoding.Default.GetString(bytPage)
                     Catch ex As Exception
                     End Try
 
@@ -108,28 +108,28 @@ Partial Public Class AddMovie
                             If Mid(strPhotoUrl, Len(strPhotoUrl) - 2, 3) = "jpg" Then
                                 lblStatus.Text = LocalizationString(10074)
                                 Application.DoEvents()
-                                objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & objDirector & ".jpg")
-                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & objDirector & ".jpg")
+                                objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & intDirector & ".jpg")
+                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & intDirector & ".jpg")
                                 Dim intImageHeight As Integer
                                 Dim intImageWidth As Integer
                                 intImageWidth = picActor.Image.Width
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & intDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & intDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             ElseIf Mid(strPhotoUrl, Len(strPhotoUrl) - 2, 3) = "gif" Then
                                 lblStatus.Text = LocalizationString(10074)
                                 Application.DoEvents()
-                                objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & objDirector & ".gif")
-                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & objDirector & ".gif")
+                                objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & intDirector & ".gif")
+                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & intDirector & ".gif")
                                 Dim intImageHeight As Integer
                                 Dim intImageWidth As Integer
                                 intImageWidth = picActor.Image.Width
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & intDirector & ".gif', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & intDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
                         ElseIf InStr(strSource, "<a name=""headshot") > 0 Then
@@ -142,15 +142,15 @@ Partial Public Class AddMovie
                             If Mid(strPhotoUrl, Len(strPhotoUrl) - 2, 3) = "jpg" Then
                                 lblStatus.Text = LocalizationString(10074)
                                 Application.DoEvents()
-                                objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & objDirector & ".jpg")
-                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & objDirector & ".jpg")
+                                objWebpage.DownloadFile(strPhotoUrl, strRoot & "Photos\Director" & intDirector & ".jpg")
+                                picActor.Image = Image.FromFile(strRoot & "Photos/Director" & intDirector & ".jpg")
                                 Dim intImageHeight As Integer
                                 Dim intImageWidth As Integer
                                 intImageWidth = picActor.Image.Width
                                 intImageHeight = picActor.Image.Height
 
                                 Dim strPhotoSQL As String
-                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & objDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & objDirector
+                                strPhotoSQL = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strRoot) & "Photos\Director" & intDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strPhotoUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & intDirector
                                 cnMyMovies.Execute(strPhotoSQL)
                             End If
                         End If
@@ -159,7 +159,7 @@ Partial Public Class AddMovie
             End If
         Else
         'Update id
-            objDirector = rsMyMovies.Fields("intID").Value
+            intDirector = rsMyMovies.Fields("intID").Value
         End If
 
     'Get certification id
@@ -176,14 +176,14 @@ Partial Public Class AddMovie
             strSQL = "SELECT intID FROM tblCertifications WHERE nvcName = '" & SecureSQL(cmbMPAARating.Items(cmbMPAARating.SelectedIndex)) & "'"
             rsMyMovies.Close()
             rsMyMovies.Open(strSQL, cnMyMovies)
-            If rsMyMovies.EOF Then objCertification = Nothing Else objCertification = rsMyMovies.Fields("intID").Value
+            If rsMyMovies.EOF Then intCertification = Nothing Else intCertification = rsMyMovies.Fields("intID").Value
         Else
         'Update id
-            objCertification = rsMyMovies.Fields("intID").Value
+            intCertification = rsMyMovies.Fields("intID").Value
         End If
 
     'Get title id
-        objTitle = aryEditMovieIds(cmbMovies.SelectedIndex)
+        intTitle = aryEditMovieIds(cmbMovies.SelectedIndex)
 
     'Get default values if not inserted
         If txtProductionYear.Text = "" Then txtProductionYear.Text = "0000"
@@ -198,7 +198,7 @@ Partial Public Class AddMovie
         End If
 
     'Update movie information in tblTitles
-        strSQL = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(Strings.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(Strings.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(Strings.Left(txtDirector.Text, 255)) & "', intDirector = " & objDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strDVDRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & objGenre & ", nvcFolder = '" & SecureSQL(Strings.Left(strFolder, 255)) & "', nvcCover = '" & SecureSQL(strCover) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(Strings.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(Strings.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(Strings.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & objCertification & ", nvcCertificationCause = '" & SecureSQL(Strings.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & objTitle & ";"
+        strSQL = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(Strings.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(Strings.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(Strings.Left(txtDirector.Text, 255)) & "', intDirector = " & intDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strDVDRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & intGenre & ", nvcFolder = '" & SecureSQL(Strings.Left(strFolder, 255)) & "', nvcCover = '" & SecureSQL(strCover) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(Strings.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(Strings.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(Strings.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & intCertification & ", nvcCertificationCause = '" & SecureSQL(Strings.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & intTitle & ";"
         cnMyMovies.Execute(strSQL)
 
     'Close database connection

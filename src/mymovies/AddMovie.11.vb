@@ -183,10 +183,10 @@ Partial Public Class AddMovie
             btnAddTitle.Text = "Update title"
             lstResults.Items.Clear()
             txtSearch.Text = ""
-            Dim ids As Integer
+            Dim intTitleId As Integer
             ' This handler does nothing when SelectedIndex is -1, so clearing the selection
             ' elsewhere does not reload a title.
-            ids = aryEditMovieIds.Item(cmbMovies.SelectedIndex)
+            intTitleId = aryEditMovieIds.Item(cmbMovies.SelectedIndex)
 
             Dim cmdDatabase As OleDbCommand
             Dim cnDatabase As OleDbConnection
@@ -204,7 +204,7 @@ Partial Public Class AddMovie
                                         "tblTitles.nvcTrailerUrl, tblCertifications.nvcName, tblTitles.nvcCertificationCause " & _
                                         "FROM (tblTitles LEFT JOIN tblGenres ON tblGenres.intId = tblTitles.intGenre) " & _
                                         "LEFT JOIN tblCertifications ON tblCertifications.intId = tblTitles.intCertification " & _
-                                        "WHERE tblTitles.intId = " & ids & ";"
+                                        "WHERE tblTitles.intId = " & intTitleId & ";"
             drDatabase = cmdDatabase.ExecuteReader()
             If drDatabase.Read Then
                 If Not drDatabase.IsDBNull(0) Then
@@ -247,12 +247,10 @@ Partial Public Class AddMovie
                         ' clears the picture.
                         If File.Exists(GetInstallPath() & "Covers\" & drDatabase.GetString(8) & ".jpg") Then
                             OpenCoverFile.FileName = GetInstallPath() & "Covers/" & drDatabase.GetString(8) & ".jpg"
-                            Dim img As Image
                             ' Image.FromFile keeps the file open while the image is alive, which
                             ' is why the delete handler disposes the picture before removing cover
                             ' files.
-                            img = Image.FromFile(OpenCoverFile.FileName)
-                            picCover.Image = img
+                            picCover.Image = Image.FromFile(OpenCoverFile.FileName)
                         Else
                             picCover.Image = Nothing
                         End If
@@ -383,8 +381,8 @@ Partial Public Class AddMovie
             ' The cover name is read before the title row is deleted, because the row is the only
             ' place that name is stored.
             cmdDatabase.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & aryEditMovieIds.Item(cmbMovies.SelectedIndex)
-            Dim result As String = Convert.ToString(cmdDatabase.ExecuteScalar)
-            If Not result Is Nothing AndAlso result <> "" Then
+            Dim strCover As String = Convert.ToString(cmdDatabase.ExecuteScalar)
+            If Not strCover Is Nothing AndAlso strCover <> "" Then
                 ' The displayed image is disposed to release the file that Image.FromFile holds
                 ' open, so the cover can be deleted.
                 If Not picCover.Image Is Nothing Then
@@ -397,10 +395,10 @@ Partial Public Class AddMovie
                     ' The main cover and its tmb, onl and out variants share the same base name.
                     ' If one delete throws, the remaining files in this block are skipped, but the
                     ' database rows are still deleted.
-                    If File.Exists(GetInstallPath() & "Covers\" & result & ".jpg") Then File.Delete(GetInstallPath() & "Covers\" & result & ".jpg")
-                    If File.Exists(GetInstallPath() & "Covers\tmb" & result & ".jpg") Then File.Delete(GetInstallPath() & "Covers\tmb" & result & ".jpg")
-                    If File.Exists(GetInstallPath() & "Covers\onl" & result & ".jpg") Then File.Delete(GetInstallPath() & "Covers\onl" & result & ".jpg")
-                    If File.Exists(GetInstallPath() & "Covers\out" & result & ".jpg") Then File.Delete(GetInstallPath() & "Covers\out" & result & ".jpg")
+                    If File.Exists(GetInstallPath() & "Covers\" & strCover & ".jpg") Then File.Delete(GetInstallPath() & "Covers\" & strCover & ".jpg")
+                    If File.Exists(GetInstallPath() & "Covers\tmb" & strCover & ".jpg") Then File.Delete(GetInstallPath() & "Covers\tmb" & strCover & ".jpg")
+                    If File.Exists(GetInstallPath() & "Covers\onl" & strCover & ".jpg") Then File.Delete(GetInstallPath() & "Covers\onl" & strCover & ".jpg")
+                    If File.Exists(GetInstallPath() & "Covers\out" & strCover & ".jpg") Then File.Delete(GetInstallPath() & "Covers\out" & strCover & ".jpg")
                 Catch ex As Exception
                     'Sometimes the file is already used by bitmapping
                 End Try

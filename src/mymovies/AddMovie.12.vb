@@ -90,7 +90,7 @@ Partial Public Class AddMovie
         End If
 
         If intVersion <= 2 Then
-            MsgBox(LocalizationString(10081), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10081), MsgBoxStyle.OKOnly)
             Focus()
 
             ' A second connection is needed for the UPDATE statements. objConn is busy with the
@@ -151,7 +151,7 @@ Partial Public Class AddMovie
                             ' text between the first "=" and either "&" or the end of the link.
                             ' For example, "...PublishedID=123&x=1" gives 123.
                             intPos = InStr(strHtml, "http://videodetective.com/home.asp?PublishedID=")
-                            intEndPos = InStr(intPos, strHtml, Chr(34))
+                            intEndPos = InStr(intPos, strHtml, ControlChars.Quote)
 
                             Dim strUrl1 As String = Mid(strHtml, intPos, intEndPos - intPos)
                             intPos = InStr(strUrl1, "=") + 1
@@ -178,9 +178,9 @@ Partial Public Class AddMovie
                             End Try
 
                             If strHtml2 <> "" Then
-                                If InStr(strHtml2, "<REF HREF=" & Chr(34) & "http://") > 0 Then
-                                    intPos = InStr(strHtml2, "<REF HREF=" & Chr(34) & "http://") + 11
-                                    intEndPos = InStr(intPos, strHtml2, Chr(34))
+                                If InStr(strHtml2, "<REF HREF=" & ControlChars.Quote & "http://") > 0 Then
+                                    intPos = InStr(strHtml2, "<REF HREF=" & ControlChars.Quote & "http://") + 11
+                                    intEndPos = InStr(intPos, strHtml2, ControlChars.Quote)
 
                                     strTrailerUrl = Mid(strHtml2, intPos, intEndPos - intPos)
                                 End If
@@ -208,13 +208,13 @@ Partial Public Class AddMovie
             objCmd.CommandText = "UPDATE tblDatabase SET intVersion = 3"
             objCmd.ExecuteNonQuery()
 
-            MsgBox(LocalizationString(10082), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10082), MsgBoxStyle.OKOnly)
             Focus()
         End If
 
 
         If intVersion <= 3 Then
-            MsgBox(LocalizationString(10083), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10083), MsgBoxStyle.OKOnly)
             Focus()
 
             Dim objCmd = objConn.CreateCommand()
@@ -355,13 +355,13 @@ Partial Public Class AddMovie
 
             objConn2.Close()
 
-            MsgBox(LocalizationString(10086), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10086), MsgBoxStyle.OKOnly)
             Focus()
         End If
 
 
         If intVersion <= 4 Then
-            MsgBox(LocalizationString(10145), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10145), MsgBoxStyle.OKOnly)
             Focus()
 
             Try
@@ -466,7 +466,7 @@ Partial Public Class AddMovie
                                             ' The offset 17 is the length of <td valign="top">, so
                                             ' the character name starts right after that tag and
                                             ' ends at the next "</td>".
-                                            intStartPos = InStr(intStartPos, strHtml, "<td valign=" & Chr(34) & "top" & Chr(34) & ">")
+                                            intStartPos = InStr(intStartPos, strHtml, "<td valign=" & ControlChars.Quote & "top" & ControlChars.Quote & ">")
                                             If intStartPos > 0 Then intStartPos = intStartPos + 17
                                         End If
                                         If intStartPos > 0 Then
@@ -544,13 +544,13 @@ Partial Public Class AddMovie
 
             objConn2.Close()
 
-            MsgBox(LocalizationString(10147), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10147), MsgBoxStyle.OKOnly)
             Focus()
         End If
 
 
         If intVersion <= 5 Then
-            MsgBox(LocalizationString(10148), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10148), MsgBoxStyle.OKOnly)
             Focus()
 
             Try
@@ -624,12 +624,12 @@ Partial Public Class AddMovie
                         Dim strBio As String = ""
 
                         If InStr(strHtml, "Mini biography") <> 0 Then
-                            If InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & Chr(34) & "biopar" & Chr(34) & ">") <> 0 Then
+                            If InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & ControlChars.Quote & "biopar" & ControlChars.Quote & ">") <> 0 Then
                                 ' The offset 18 is the length of <p class="biopar">. The biography
                                 ' runs from there to the next "<hr". Further paragraph tags are
                                 ' removed, each "</p>" becomes a line break, and HTML entities are
                                 ' decoded.
-                                intBioPos = InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & Chr(34) & "biopar" & Chr(34) & ">") + 18
+                                intBioPos = InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & ControlChars.Quote & "biopar" & ControlChars.Quote & ">") + 18
                                 If intBioPos > 0 Then
                                     intBioEndPos = InStr(intBioPos, strHtml, "<hr")
                                 Else
@@ -637,7 +637,7 @@ Partial Public Class AddMovie
                                 End If
                                 If intBioPos > 0 Then
                                     strBio = Mid(strHtml, intBioPos, intBioEndPos - intBioPos)
-                                    strBio = Replace(strBio, "<p class=" & Chr(34) & "biopar" & Chr(34) & ">", "")
+                                    strBio = Replace(strBio, "<p class=" & ControlChars.Quote & "biopar" & ControlChars.Quote & ">", "")
                                     strBio = Replace(strBio, "</p>", vbNewLine)
                                     strBio = HttpUtility.HtmlDecode(strBio)
                                     strBio = Trim(strBio)
@@ -706,8 +706,8 @@ Partial Public Class AddMovie
                         Dim strBio As String = ""
 
                         If InStr(strHtml, "Mini biography") <> 0 Then
-                            If InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & Chr(34) & "biopar" & Chr(34) & ">") <> 0 Then
-                                intBioPos = InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & Chr(34) & "biopar" & Chr(34) & ">") + 18
+                            If InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & ControlChars.Quote & "biopar" & ControlChars.Quote & ">") <> 0 Then
+                                intBioPos = InStr(InStr(strHtml, "Mini biography"), strHtml, "<p class=" & ControlChars.Quote & "biopar" & ControlChars.Quote & ">") + 18
                                 If intBioPos > 0 Then
                                     intBioEndPos = InStr(intBioPos, strHtml, "<hr")
                                 Else
@@ -715,7 +715,7 @@ Partial Public Class AddMovie
                                 End If
                                 If intBioPos > 0 Then
                                     strBio = Mid(strHtml, intBioPos, intBioEndPos - intBioPos)
-                                    strBio = Replace(strBio, "<p class=" & Chr(34) & "biopar" & Chr(34) & ">", "")
+                                    strBio = Replace(strBio, "<p class=" & ControlChars.Quote & "biopar" & ControlChars.Quote & ">", "")
                                     strBio = Replace(strBio, "</p>", vbNewLine)
                                     strBio = HttpUtility.HtmlDecode(strBio)
                                     strBio = Trim(strBio)
@@ -739,13 +739,13 @@ Partial Public Class AddMovie
             objCmd.ExecuteNonQuery()
 
             lblStatus.Text = ""
-            MsgBox(LocalizationString(10149), MsgBoxStyle.OKOnly, )
+            MsgBox(LocalizationString(10149), MsgBoxStyle.OKOnly)
             Focus()
         End If
 
 
         If intVersion <= 6 Then
-            MsgBox("Updating cover images. Before clicking OK to this box, please ensure that all network drives where covers could be located are mounted and accessible.", MsgBoxStyle.OKOnly, )
+            MsgBox("Updating cover images. Before clicking OK to this box, please ensure that all network drives where covers could be located are mounted and accessible.", MsgBoxStyle.OKOnly)
 
             ' New files are written to NewCovers first. The existing covers stay in place until
             ' every title has been converted.
@@ -757,8 +757,8 @@ Partial Public Class AddMovie
             ' cover image when the folders are swapped.
             picCover.Image = Nothing
             Dim objCmd = objConn.CreateCommand()
-            ' Titles are processed in id order. Each title gets a new GUID even if it already had
-            ' a cover.
+            ' Titles are processed in id order. Every title whose nvcCover names an existing file
+            ' gets a new GUID.
             objCmd.CommandText = "SELECT intId, nvcLocalTitle, nvcCover, intCoverWidth, intCoverHeight FROM tblTitles ORDER BY intId"
             Dim objReader As OleDb.OleDbDataReader = objCmd.ExecuteReader
 
@@ -886,7 +886,7 @@ Partial Public Class AddMovie
             objCmd.CommandText = "UPDATE tblDatabase SET intVersion = 7"
             objCmd.ExecuteNonQuery()
 
-            MsgBox("Update of cover images finished.", MsgBoxStyle.OKOnly, )
+            MsgBox("Update of cover images finished.", MsgBoxStyle.OKOnly)
         End If
 
 

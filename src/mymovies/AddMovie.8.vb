@@ -47,18 +47,18 @@ Partial Public Class AddMovie
         If cmbMovies.SelectedIndex = -1 Then
             If txtLocalTitle.Text <> "" Then
                 If rbtOnline.Checked Then
-                    Dim strFileName As String = OpenCoverFile.FileName
-                    If strFileName <> Nothing Then
-                        If strFileName <> "" Then
+                    Dim strCoverFolder As String = OpenCoverFile.FileName
+                    If strCoverFolder <> Nothing Then
+                        If strCoverFolder <> "" Then
                             ' Unlike the search suggestion, this keeps the trailing slash, so
                             ' the folder dialog opens in "C:/Movies/Alien/".
-                            strFileName = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "/"))
+                            strCoverFolder = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "/"))
                         End If
                     Else
-                        strFileName = ""
+                        strCoverFolder = ""
                     End If
 
-                    SelectVideoFolder.SelectedPath = strFileName
+                    SelectVideoFolder.SelectedPath = strCoverFolder
 
                     ' Cancelling the folder dialog writes no covers and adds no title.
                     If SelectVideoFolder.ShowDialog() = Windows.Forms.DialogResult.OK Then

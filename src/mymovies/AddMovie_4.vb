@@ -346,13 +346,13 @@ Partial Public Class AddMovie
                                             'Save director image
                                             picActor.Image.Save(GetInstallPath() & "Photos/Director" & intDirector & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
-                                            Dim bytWidth As Integer = picActor.Image.Width
-                                            Dim bytHeight As Integer = picActor.Image.Height
+                                            Dim intWidth As Integer = picActor.Image.Width
+                                            Dim intHeight As Integer = picActor.Image.Height
 
                                             cmdTarget = conTarget.CreateCommand
                                             ' The stored image path is absolute and includes the
                                             ' install path at the time of import.
-                                            cmdTarget.CommandText = "UPDATE tblDirectors SET nvcImage = '" & GetInstallPath() & "Photos\Director" & intDirector & ".jpg', intImageWidth = " & bytWidth & ", intImageHeight = " & bytHeight & " WHERE intId = " & intDirector
+                                            cmdTarget.CommandText = "UPDATE tblDirectors SET nvcImage = '" & GetInstallPath() & "Photos\Director" & intDirector & ".jpg', intImageWidth = " & intWidth & ", intImageHeight = " & intHeight & " WHERE intId = " & intDirector
                                             cmdTarget.ExecuteNonQuery()
                                         End If
                                     Else
@@ -393,11 +393,11 @@ Partial Public Class AddMovie
                                                     'Save director image
                                                     picActor.Image.Save(GetInstallPath() & "Photos/Director" & intDirector & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
-                                                    Dim bytWidth As Integer = picActor.Image.Width
-                                                    Dim bytHeight As Integer = picActor.Image.Height
+                                                    Dim intWidth As Integer = picActor.Image.Width
+                                                    Dim intHeight As Integer = picActor.Image.Height
 
                                                     cmdTarget = conTarget.CreateCommand
-                                                    cmdTarget.CommandText = "UPDATE tblDirectors SET nvcImage = '" & GetInstallPath() & "Photos\Director" & intDirector & ".jpg', intImageWidth = " & bytWidth & ", intImageHeight = " & bytHeight & " WHERE intId = " & intDirector
+                                                    cmdTarget.CommandText = "UPDATE tblDirectors SET nvcImage = '" & GetInstallPath() & "Photos\Director" & intDirector & ".jpg', intImageWidth = " & intWidth & ", intImageHeight = " & intHeight & " WHERE intId = " & intDirector
                                                     cmdTarget.ExecuteNonQuery()
                                                 End If
                                             End If
@@ -441,8 +441,8 @@ Partial Public Class AddMovie
 
                                     'Save cover file
                                     Dim nvcCover As String = ""
-                                    Dim bytCoverWidth As Integer = 0
-                                    Dim bytCoverHeight As Integer = 0
+                                    Dim intCoverWidth As Integer = 0
+                                    Dim intCoverHeight As Integer = 0
 
                                     ' The cover is read from IMAGES\<ID>f.jpg, using the export ID
                                     ' of the record.
@@ -454,8 +454,8 @@ Partial Public Class AddMovie
                                         ' and are deleted by the Covers sweep at the end.
                                         Dim nvcCoverGuid As String = Guid.NewGuid.ToString
 
-                                        bytCoverWidth = picCover.Image.Width
-                                        bytCoverHeight = picCover.Image.Height
+                                        intCoverWidth = picCover.Image.Width
+                                        intCoverHeight = picCover.Image.Height
 
                                         Dim nvcCoverName As String = nvcCoverGuid & ".jpg"
                                         Dim nvcThumbnailCoverName As String = "tmb" & nvcCoverGuid & ".jpg"
@@ -465,10 +465,10 @@ Partial Public Class AddMovie
                                         ' variant needs a matching prefix there.
                                         Dim nvcOnlineCoverName As String = "onl" & nvcCoverGuid & ".jpg"
                                         Dim nvcOutCoverName As String = "out" & nvcCoverGuid & ".jpg"
-                                        Dim bytNewCoverThumbnailWidth As Integer = 1
-                                        Dim bytNewCoverThumbnailHeight As Integer = 1
-                                        Dim bytOldCoverWidth As Integer = picCover.Image.Width
-                                        Dim bytOldCoverHeight As Integer = picCover.Image.Height
+                                        Dim intNewCoverThumbnailWidth As Integer = 1
+                                        Dim intNewCoverThumbnailHeight As Integer = 1
+                                        Dim intOldCoverWidth As Integer = picCover.Image.Width
+                                        Dim intOldCoverHeight As Integer = picCover.Image.Height
 
                                         ' The full-size cover is written again as JPEG, whatever
                                         ' the source encoding.
@@ -478,47 +478,47 @@ Partial Public Class AddMovie
                                         ' the aspect ratio. For example, 600 x 800 gives 6 > 5.71,
                                         ' so the size is 100 x 133. 500 x 900 gives 5 < 6.43, so
                                         ' the size is 78 x 140.
-                                        If bytOldCoverWidth / 100 > bytOldCoverHeight / 140 Then
-                                            bytNewCoverThumbnailWidth = 100
-                                            bytNewCoverThumbnailHeight = CInt(bytOldCoverHeight * (100 / bytOldCoverWidth))
+                                        If intOldCoverWidth / 100 > intOldCoverHeight / 140 Then
+                                            intNewCoverThumbnailWidth = 100
+                                            intNewCoverThumbnailHeight = CInt(intOldCoverHeight * (100 / intOldCoverWidth))
                                         Else
-                                            bytNewCoverThumbnailWidth = CInt(bytOldCoverWidth * (140 / bytOldCoverHeight))
-                                            bytNewCoverThumbnailHeight = 140
+                                            intNewCoverThumbnailWidth = CInt(intOldCoverWidth * (140 / intOldCoverHeight))
+                                            intNewCoverThumbnailHeight = 140
                                         End If
 
                                         'Create thumbnailimage
-                                        Dim imgThumbnail As New System.Drawing.Bitmap(picCover.Image, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        Dim imgThumbnail As New System.Drawing.Bitmap(picCover.Image, intNewCoverThumbnailWidth, intNewCoverThumbnailHeight)
                                         Dim imgThumbnailGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(imgThumbnail)
 
                                         imgThumbnailGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
-                                        imgThumbnailGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        imgThumbnailGraphics.DrawImage(picCover.Image, 0, 0, intNewCoverThumbnailWidth, intNewCoverThumbnailHeight)
                                         imgThumbnailGraphics.Dispose()
                                         imgThumbnail.Save(GetInstallPath() & "Covers/" & nvcThumbnailCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgThumbnail.Dispose()
 
                                         'Create onlineimage
-                                        Dim imgOnline As New System.Drawing.Bitmap(picCover.Image, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        Dim imgOnline As New System.Drawing.Bitmap(picCover.Image, intNewCoverThumbnailWidth, intNewCoverThumbnailHeight)
                                         Dim imgOnlineGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(imgOnline)
 
                                         imgOnlineGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
-                                        imgOnlineGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        imgOnlineGraphics.DrawImage(picCover.Image, 0, 0, intNewCoverThumbnailWidth, intNewCoverThumbnailHeight)
                                         ' The badge is drawn 56 x 56 in the top-right corner of
                                         ' the thumbnail.
                                         Using imgBadge As Image = Image.FromFile(GetInstallPath() & "Images/Online.png")
-                                            imgOnlineGraphics.DrawImage(imgBadge, bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                            imgOnlineGraphics.DrawImage(imgBadge, intNewCoverThumbnailWidth - 56, 0, 56, 56)
                                         End Using
                                         imgOnlineGraphics.Dispose()
                                         imgOnline.Save(GetInstallPath() & "Covers/" & nvcOnlineCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
                                         imgOnline.Dispose()
 
                                         'Create offlineimage
-                                        Dim imgOut As New System.Drawing.Bitmap(picCover.Image, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        Dim imgOut As New System.Drawing.Bitmap(picCover.Image, intNewCoverThumbnailWidth, intNewCoverThumbnailHeight)
                                         Dim imgOutGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(imgOut)
 
                                         imgOutGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
-                                        imgOutGraphics.DrawImage(picCover.Image, 0, 0, bytNewCoverThumbnailWidth, bytNewCoverThumbnailHeight)
+                                        imgOutGraphics.DrawImage(picCover.Image, 0, 0, intNewCoverThumbnailWidth, intNewCoverThumbnailHeight)
                                         Using imgBadge As Image = Image.FromFile(GetInstallPath() & "Images/Out.png")
-                                            imgOutGraphics.DrawImage(imgBadge, bytNewCoverThumbnailWidth - 56, 0, 56, 56)
+                                            imgOutGraphics.DrawImage(imgBadge, intNewCoverThumbnailWidth - 56, 0, 56, 56)
                                         End Using
                                         imgOutGraphics.Dispose()
                                         imgOut.Save(GetInstallPath() & "Covers/" & nvcOutCoverName, System.Drawing.Imaging.ImageFormat.Jpeg)
@@ -547,14 +547,14 @@ Partial Public Class AddMovie
                                         cmdTarget = conTarget.CreateCommand
                                         ' The update also refreshes nvcImportGuid, which keeps
                                         ' this title out of the removal step after the loop.
-                                        cmdTarget.CommandText = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(nvcLocalTitle) & "', nvcOriginalTitle = '" & SecureSQL(nvcOriginalTitle) & "', ntxDescription = '" & SecureSQL(ntxDescription) & "', nvcDirector = '" & SecureSQL(nvcDirector) & "', intDirector = " & intDirector & ", intProductionYear = " & intProductionYear & ", datDVDRelease = " & datDVDReleaseData & ", intRating = " & intRating & ", intRuntime = " & intRuntime & ", intGenre = " & intGenre & ", intOfflineNumber = " & intOfflineNumber & ", nvcImportGuid = '" & nvcImportGuid & "', nvcCover = '" & nvcCover & "' , intCoverWidth = " & bytCoverWidth & " , intCoverHeight = " & bytCoverHeight & ", intCertification = " & intCertification & ", bitOnline = " & bitOnline & ", nvcFolder = '" & SecureSQL(nvcFolder) & "' WHERE nvcImportId = '" & SecureSQL(nvcImportId) & "'"
+                                        cmdTarget.CommandText = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(nvcLocalTitle) & "', nvcOriginalTitle = '" & SecureSQL(nvcOriginalTitle) & "', ntxDescription = '" & SecureSQL(ntxDescription) & "', nvcDirector = '" & SecureSQL(nvcDirector) & "', intDirector = " & intDirector & ", intProductionYear = " & intProductionYear & ", datDVDRelease = " & datDVDReleaseData & ", intRating = " & intRating & ", intRuntime = " & intRuntime & ", intGenre = " & intGenre & ", intOfflineNumber = " & intOfflineNumber & ", nvcImportGuid = '" & nvcImportGuid & "', nvcCover = '" & nvcCover & "' , intCoverWidth = " & intCoverWidth & " , intCoverHeight = " & intCoverHeight & ", intCertification = " & intCertification & ", bitOnline = " & bitOnline & ", nvcFolder = '" & SecureSQL(nvcFolder) & "' WHERE nvcImportId = '" & SecureSQL(nvcImportId) & "'"
                                         cmdTarget.ExecuteNonQuery()
                                     Else
                                         drReader.Close()
 
                                         'Title not found so add it
                                         cmdTarget = conTarget.CreateCommand
-                                        cmdTarget.CommandText = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, intOfflineNumber, nvcImportGuid, nvcImportId, nvcCover, intCoverWidth, intCoverHeight, intCertification, bitOnline, nvcFolder) VALUES ('" & SecureSQL(nvcLocalTitle) & "', '" & SecureSQL(nvcOriginalTitle) & "', '" & SecureSQL(ntxDescription) & "', '" & SecureSQL(nvcDirector) & "', " & intDirector & ", " & intProductionYear & ", " & datDVDReleaseData & ", " & intRating & ", " & intRuntime & ", " & intGenre & ", " & intOfflineNumber & ", '" & nvcImportGuid & "', '" & SecureSQL(nvcImportId) & "','" & nvcCover & "'," & bytCoverWidth & "," & bytCoverHeight & "," & intCertification & "," & bitOnline & ",'" & SecureSQL(nvcFolder) & "')"
+                                        cmdTarget.CommandText = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, intOfflineNumber, nvcImportGuid, nvcImportId, nvcCover, intCoverWidth, intCoverHeight, intCertification, bitOnline, nvcFolder) VALUES ('" & SecureSQL(nvcLocalTitle) & "', '" & SecureSQL(nvcOriginalTitle) & "', '" & SecureSQL(ntxDescription) & "', '" & SecureSQL(nvcDirector) & "', " & intDirector & ", " & intProductionYear & ", " & datDVDReleaseData & ", " & intRating & ", " & intRuntime & ", " & intGenre & ", " & intOfflineNumber & ", '" & nvcImportGuid & "', '" & SecureSQL(nvcImportId) & "','" & nvcCover & "'," & intCoverWidth & "," & intCoverHeight & "," & intCertification & "," & bitOnline & ",'" & SecureSQL(nvcFolder) & "')"
                                         cmdTarget.ExecuteNonQuery()
 
                                         cmdTarget = conTarget.CreateCommand
@@ -632,11 +632,11 @@ Partial Public Class AddMovie
                                                     'Save actor image
                                                     picActor.Image.Save(GetInstallPath() & "Photos/Actor" & intActor & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
-                                                    Dim bytOldWidth As Integer = picActor.Image.Width
-                                                    Dim bytOldHeight As Integer = picActor.Image.Height
+                                                    Dim intOldWidth As Integer = picActor.Image.Width
+                                                    Dim intOldHeight As Integer = picActor.Image.Height
 
                                                     cmdTarget = conTarget.CreateCommand
-                                                    cmdTarget.CommandText = "UPDATE tblActors SET nvcImage = '" & GetInstallPath() & "Photos\Actor" & intActor & ".jpg', intImageWidth = " & bytOldWidth & ", intImageHeight = " & bytOldHeight & " WHERE intId = " & intActor
+                                                    cmdTarget.CommandText = "UPDATE tblActors SET nvcImage = '" & GetInstallPath() & "Photos\Actor" & intActor & ".jpg', intImageWidth = " & intOldWidth & ", intImageHeight = " & intOldHeight & " WHERE intId = " & intActor
                                                     cmdTarget.ExecuteNonQuery()
                                                 End If
                                             End If
@@ -671,11 +671,11 @@ Partial Public Class AddMovie
                                                     'Save actor image
                                                     picActor.Image.Save(GetInstallPath() & "Photos/Actor" & intActor & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
-                                                    Dim bytWidth As Integer = picActor.Image.Width
-                                                    Dim bytHeight As Integer = picActor.Image.Height
+                                                    Dim intWidth As Integer = picActor.Image.Width
+                                                    Dim intHeight As Integer = picActor.Image.Height
 
                                                     cmdTarget = conTarget.CreateCommand
-                                                    cmdTarget.CommandText = "UPDATE tblActors SET nvcImage = '" & GetInstallPath() & "Photos\Actor" & intActor & ".jpg', intImageWidth = " & bytWidth & ", intImageHeight = " & bytHeight & " WHERE intId = " & intActor
+                                                    cmdTarget.CommandText = "UPDATE tblActors SET nvcImage = '" & GetInstallPath() & "Photos\Actor" & intActor & ".jpg', intImageWidth = " & intWidth & ", intImageHeight = " & intHeight & " WHERE intId = " & intActor
                                                     cmdTarget.ExecuteNonQuery()
                                                 End If
                                             Else
