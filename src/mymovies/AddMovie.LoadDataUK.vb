@@ -272,7 +272,7 @@ Partial Public Class AddMovie
                     If strTmpTrailersPage <> "" Then
                         If InStr(strTmpTrailersPage, "http://videodetective.com/home.asp?PublishedID=") > 0 Then
                             i = InStr(strTmpTrailersPage, "http://videodetective.com/home.asp?PublishedID=")
-                            ' The URL runs from the marker to the next double quote, Chr(34).
+                            ' The URL runs from the marker to the next double quote.
                             If i > 0 Then k = InStr(i, strTmpTrailersPage, ControlChars.Quote) Else k = 0
                             If i > 0 Then
                                 'Bingo we got the url
